@@ -1267,7 +1267,9 @@ NextObject:
              IRAObject.Roth401kPlan = False AndAlso _
              IRAObject.Normal457Plan = False Then
             IraFound = True
-            TotalIraBalance = TotalIraBalance + IRAObject.YearsEndingBalance
+            ' The IRAs' year-end step has already carried the ending balance into the starting
+            ' balance and cleared the ending one.
+            TotalIraBalance = TotalIraBalance + IRAObject.YearsStartingBalance
           End If
         End If
       Next

@@ -877,7 +877,7 @@ Friend Class DisplayManager
             .AxisX.Title.Text = "Approximate Final Estate Value (Future Dollars)"
             .AxisX.LabelsFormat.Format = AxisFormat.Number
             .AxisY.LabelsFormat.Decimals = 0            ' Decimals to display in the labels
-            .AxisY.Min = 15
+            .AxisY.Min = 0
             .AxisY.Title.Text = "Probability" + ControlChars.Lf + ControlChars.Cr + "Percentage"
             ' This adds 10% headroom to the Y axis, so a maximum of 40 becomes 44.
             .AxisY.Max = .AxisY.Max * 1.1

@@ -51,6 +51,7 @@ Partial Friend Class PlanItem
                     ' an earlier build never reach the lines printed below.
                     TotalIRA401k = 0
                     TotalRoth = 0
+                    TotalNormal457Plan = 0
                     TotalOtherAsset = 0
                     TotalLongTermAsset = 0
                     TotalCost = 0

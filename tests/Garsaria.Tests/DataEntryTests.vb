@@ -255,6 +255,16 @@ Public Class DataEntryTests
     End Sub
 
     <Fact>
+    Public Sub TheSummaryTotalsAreTheSameEachTimeTheRootIsShown()
+        Dim o = Outline(TestPlans.PlanXml("<iras><ira><title>457</title><owner>Pat</owner><startingvalue>10000</startingvalue><normal457plan>True</normal457plan></ira></iras>"))
+        For Each Shown In {1, 2}
+            o.TreeView1.SelectedNode = Node(o, "457")
+            o.TreeView1.SelectedNode = Node(o, "Forecaster")
+            Assert.Contains(" Total 457 Plans=10,000 |", Grid(o))
+        Next
+    End Sub
+
+    <Fact>
     Public Sub CancelPutsThePlanBackAsItWas()
         ' Cancel (like Finish) first sends a mouse-leave message through user32, which threw on Mono
         ' before the click was handled.

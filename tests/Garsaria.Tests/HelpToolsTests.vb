@@ -187,11 +187,18 @@ Public Class HelpToolsTests
         Assert.Equal({"Bad entry for year value", "Bad entry for year value"}, Boxes)
         Assert.Equal(2030, Garsaria.TraceYear)
 
+        ' The main window's start turns the sample-file run off, and with it the trace's silence.
+        TestBaseSampleFiles.DoTestBaseSampleFiles = False
         Assert.True(MDI.CalculateForecast())
         Dim TraceFile = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "ForecasterTrace-2030.txt")
         Assert.Equal(TraceFile, Garsaria.TraceFile)
         Assert.True(IO.File.Exists(TraceFile))
         Assert.Equal(0, Garsaria.TraceYear)
+        ' The owner's year-end line gives the IRA's own ending balance.
+        Dim Lines = IO.File.ReadAllLines(TraceFile)
+        Dim Balance = Lines.First(Function(L) L.Contains("IRA- Years Ending Balance = ")).Split("="c).Last
+        Assert.NotEqual(" 0", Balance)
+        Assert.Contains(Lines, Function(L) L.EndsWith("Pat, Years Ending Traditional+Rollover IRA Balance =" & Balance))
 
         ' View Last Trace: here the file opens in a notice (no Notepad).
         Dim Shown = ""

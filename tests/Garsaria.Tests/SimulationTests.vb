@@ -74,6 +74,25 @@ Public Class SimulationTests
     End Sub
 
     <Fact>
+    Public Sub HistogramBarsStandOnItsYAxis()
+        ' Varying returns spread 30 trials over the buckets, most of them under 15%.
+        TestPlans.Load(Plan("5000", "0").Replace("<roisd>0<", "<roisd>0.1<").Replace("<trials>5<", "<trials>30<"))
+        Assert.True(Garsaria.My.Forms.FormMDI.CalculateForecast(True))
+        Assert.True(RunProgress(False))
+        ' What the results window does when it opens.
+        Dim Window As New FormDisplay With {.DisplayObject = MonteCarloResults}
+        Window.PlotObjectData()
+        Dim Chart = Window.Chart1
+        Assert.Equal(0.0, Chart.AxisY.Min)
+        Dim Point = 0
+        Do While Chart.Legend(Point) <> ""
+            Assert.InRange(Chart.Value(0, Point), Chart.AxisY.Min, Chart.AxisY.Max)
+            Point += 1
+        Loop
+        Assert.Equal(20, Point)
+    End Sub
+
+    <Fact>
     Public Sub WithdrawalRulesRunFundsTheFirstYearAsThePlainRun()
         TestPlans.Load(Plan("20000"))
         Assert.True(Garsaria.My.Forms.FormMDI.CalculateForecast(True))
