@@ -563,7 +563,12 @@ Friend Class FormOutline
     Private Sub MenuItem_Click(ByVal sender As Object, ByVal e As EventArgs)
         Try
             Me.Show()
+            ' Mono brings a minimized MDI child back at its icon's bounds; its Bounds still hold
+            ' the size it had, which it is given back.
+            Dim OwnBounds As Rectangle = Me.Bounds
+            Dim WasMinimized As Boolean = Me.WindowState = FormWindowState.Minimized
             Me.WindowState = FormWindowState.Normal
+            If WasMinimized AndAlso Environment.OSVersion.Platform = PlatformID.Unix Then Me.Bounds = OwnBounds
             Me.Activate()
         Catch ex As ForecasterException
             Dim ThisMessage As String = ex.Message

@@ -225,6 +225,11 @@ Class PrintManager
             FormPrint = theFormPrint
             Dim Result As DialogResult
 
+            ' Mono gives only the first document of a process its printer's own paper, later ones
+            ' A4; reading the installed printers drops its cache, and the document loads the printer.
+            If Environment.OSVersion.Platform = PlatformID.Unix Then
+                Dim Printers As PrinterSettings.StringCollection = PrinterSettings.InstalledPrinters
+            End If
             Using theDocument As New PrintDocument()
 
                 ' If Printer Dialog Option Then

@@ -265,6 +265,20 @@ Public Class DataEntryTests
     End Sub
 
     <Fact>
+    Public Sub WindowMenuBringsAMinimizedOutlineBackAtItsSize()
+        Dim o = Outline()
+        o.WindowState = FormWindowState.Normal
+        o.Size = New Size(300, 200)
+        o.WindowState = FormWindowState.Minimized
+        Application.DoEvents()
+        Garsaria.My.Forms.FormMDI.WindowToolStripMenuItem.DropDownItems.Cast(Of ToolStripItem).Last(Function(m) m.Text = "Plan Outline").PerformClick()
+        Assert.Equal(New Size(300, 200), o.Size)
+        ' The size saved is that one, which New brings the outline back at.
+        Garsaria.My.Forms.FormMDI.NewToolStripMenuItem.PerformClick()
+        Assert.Equal(New Size(300, 200), MDIChildOutline.Size)
+    End Sub
+
+    <Fact>
     Public Sub CancelPutsThePlanBackAsItWas()
         ' Cancel (like Finish) first sends a mouse-leave message through user32, which threw on Mono
         ' before the click was handled.

@@ -15,6 +15,7 @@ Public Class PrintExportTests
     Implements IDisposable
 
     Private Messages As New List(Of String)
+    Private Previewed As New List(Of String)
     Private OnDialog As Action(Of Form)
     Private WithEvents Watcher As New Timer With {.Interval = 50, .Enabled = True}
     Private Const Hidden As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Static Or BindingFlags.Instance
@@ -37,7 +38,10 @@ Public Class PrintExportTests
         Watcher.Dispose()
     End Sub
 
-    ''' <summary>Message boxes are noted and answered No or OK; a print or export dialog gets OnDialog.</summary>
+    ''' <summary>
+    ''' Message boxes are noted and answered No or OK; a print or export dialog gets OnDialog; a print
+    ''' preview's paper is noted and the preview closed.
+    ''' </summary>
     Private Sub Watcher_Tick(sender As Object, e As EventArgs) Handles Watcher.Tick
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
             If f.GetType.Name = "MessageBoxForm" AndAlso f.Visible Then
@@ -48,6 +52,9 @@ Public Class PrintExportTests
                 Dim Act = OnDialog
                 OnDialog = Nothing
                 Act(f)
+            ElseIf TypeOf f Is PrintPreviewDialog AndAlso f.Visible Then
+                Previewed.Add(CType(f, PrintPreviewDialog).Document.DefaultPageSettings.PaperSize.PaperName)
+                f.Close()
             End If
         Next
     End Sub
@@ -184,6 +191,28 @@ Public Class PrintExportTests
         Assert.Equal(2, Pages.Count)
         Assert.True(Has(Pages(0), New Rectangle(130, 140, 200, 100), Color.Black))
         Assert.True(Has(Pages(1), New Rectangle(100, 100, 650, 100), Color.Black))
+    End Sub
+
+    <Fact>
+    Public Sub EveryPrintOfASessionIsOnThePrintersPaper()
+        ' Mono gave the printer's own paper to the first document of a process only, later ones A4.
+        Dim Printers = PrinterSettings.InstalledPrinters
+        Dim Paper = New PrinterSettings().DefaultPageSettings.PaperSize.PaperName
+        CalculatedPlan()
+        For Each Job In {1, 2}
+            OnDialog = Sub(f)
+                           Dim Dialog = CType(f, FormPrint)
+                           Dialog.CheckBox5.Checked = True
+                           Tick(f, "The Outline Window Tree Graph")
+                           ' Clicked once this tick is over, so that the preview's ticks come.
+                           Dialog.BeginInvoke(Sub()
+                                                  Dialog.ButtonPrint.PerformClick()
+                                                  Dialog.Close()
+                                              End Sub)
+                       End Sub
+            Entry("Plan Details...").PerformClick()
+        Next
+        Assert.Equal({Paper, Paper}, Previewed)
     End Sub
 
     <Fact>
