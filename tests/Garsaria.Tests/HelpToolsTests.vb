@@ -40,11 +40,13 @@ Public Class HelpToolsTests
     ''' <summary>
     ''' Runs Job with the stand-in server up on a free loopback port, serving Latest, and the
     ''' program's web requests sent to it as their proxy (what http_proxy does for the program).
+    ''' With Down the server is stopped first: the site is down.
     ''' </summary>
-    Private Shared Sub WithStandIn(ByVal Latest As String, ByVal SpecialMessage As String, ByVal Job As Action)
+    Private Shared Sub WithStandIn(ByVal Latest As String, ByVal SpecialMessage As String, ByVal Job As Action, Optional ByVal Down As Boolean = False)
         Dim Server As New VersionServer(Latest, 0, SpecialMessage)
         Dim SavedProxy = WebRequest.DefaultWebProxy
         Server.Start()
+        If Down Then Server.Stop()
         Try
             WebRequest.DefaultWebProxy = New WebProxy("127.0.0.1", Server.Port)
             Job()
@@ -91,12 +93,7 @@ Public Class HelpToolsTests
 
         ' The site down: the program's Internet-access message.
         Shown.Clear()
-        Dim Down As New VersionServer("6.6.9", 0)
-        Down.Start() : Down.Stop()
-        Dim SavedProxy = WebRequest.DefaultWebProxy
-        WebRequest.DefaultWebProxy = New WebProxy("127.0.0.1", Down.Port)
-        WhileAnswering(Answer, Sub() MDI.TestVersionStripMenuItem.PerformClick())
-        WebRequest.DefaultWebProxy = SavedProxy
+        WithStandIn("6.6.9", "", Sub() WhileAnswering(Answer, Sub() MDI.TestVersionStripMenuItem.PerformClick()), Down:=True)
         Assert.Equal(1, Shown.Count)
         Assert.Contains("unable to test for a newer version", Shown(0))
     End Sub
@@ -153,12 +150,7 @@ Public Class HelpToolsTests
             Assert.Equal("http://plannerhelp.example/versions.html", IO.File.ReadAllText(Opened).Trim)
 
             ' The site down: the message, and nothing is opened.
-            Dim Down As New VersionServer("6.6.9", 0)
-            Down.Start() : Down.Stop()
-            Dim SavedProxy = WebRequest.DefaultWebProxy
-            WebRequest.DefaultWebProxy = New WebProxy("127.0.0.1", Down.Port)
-            WhileAnswering(Answer, Sub() MDI.VersionHistoryToolStripMenuItem.PerformClick())
-            WebRequest.DefaultWebProxy = SavedProxy
+            WithStandIn("6.6.9", "", Sub() WhileAnswering(Answer, Sub() MDI.VersionHistoryToolStripMenuItem.PerformClick()), Down:=True)
             Assert.Equal(1, Boxes.Count)
             Assert.Contains("An Internet connection is not available", Boxes(0))
             Assert.False(Garsaria.WebSite.InternetAvailable)

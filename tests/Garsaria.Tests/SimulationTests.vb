@@ -165,7 +165,8 @@ Public Class SimulationTests
 
     <Fact>
     Public Sub StopEndsTheRun()
-        TestPlans.Load(Plan("20000", Rules:="<trials>1000</trials>"))
+        ' A plan that lasts: a run that has already failed is kept when stopped, as written.
+        TestPlans.Load(Plan("5000", "0", Rules:="<trials>1000</trials>"))
         Assert.True(Garsaria.My.Forms.FormMDI.CalculateForecast(True))
         Assert.False(RunProgress(True, 300))
         Assert.InRange(MonteCarloResults.ResultsCount, 0, 999)
