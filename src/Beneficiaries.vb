@@ -230,10 +230,6 @@ Friend Module Beneficiaries
         End If
 
       End With   ' SourceObject
-      If TraceSwitchBeneficiaryAccounting Then
-        TraceClosed()
-        TraceSwitchEstateLogging = False
-      End If
 
     Catch excpt As ForecasterException
       ' User-facing plan errors mark the transfer as failed and report it without stopping the
@@ -254,6 +250,11 @@ Friend Module Beneficiaries
       ShowMsgBox(excpt.Message & vbCrLf & vbCrLf &
                  "2. PayOutAllBeneficiaries.", MsgBoxStyle.Critical, "Forecaster", MessageBoxButtons.OK)
       CalculationCancelled = True
+    Finally
+      If TraceSwitchBeneficiaryAccounting Then
+        TraceClosed()
+        TraceSwitchEstateLogging = False
+      End If
     End Try
 
   End Sub
