@@ -429,7 +429,7 @@ Friend Class ExcelEarlyBind
             ElseIf ColIdx < ColWidth.Length Then
                 If ColWidth(ColIdx) > 1000 Then
                     Rng1.ColumnWidth = ColWidth(ColIdx) - 1000
-                    Rng1.HorizontalAlignment = Excel.Constants.xlBoth
+                    Rng1.HorizontalAlignment = Excel.XlHAlign.xlHAlignJustify
                 Else
                     Rng1.ColumnWidth = ColWidth(ColIdx)
                     Rng1.HorizontalAlignment = Excel.Constants.xlCenter ' left alignment is the default
@@ -903,8 +903,8 @@ Friend Class ExcelEarlyBind
                     ExportWithdrawalRuleDisplays(DisplayManager.WithdrawalRulesArray3, WS, ChartTitle, LineChartTop, TableFirstRow, TableFirstCol)
                     Exit Sub
                 End If
-                ' A chart is added only to a sheet that has none; otherwise oBJ remains Nothing
-                ' when its Chart is read.
+                ' A chart is added only to a sheet that has none; otherwise the sheet's first
+                ' chart object is used.
                 If .ChartObjects.Count = 0 Then
 
                     If GridType = 6 Then
@@ -914,6 +914,8 @@ Friend Class ExcelEarlyBind
                     Else
                         oBJ = .ChartObjects.Add(Left:=ExcelApp.InchesToPoints(0), Top:=ChartTop, Width:=ExcelApp.InchesToPoints(6), Height:=ExcelApp.InchesToPoints(2.5))
                     End If
+                Else
+                    oBJ = .ChartObjects(1)
                 End If
                 oChart = oBJ.Chart
                 ExcelChartRow = ExcelGridRow + 1
@@ -1224,7 +1226,7 @@ Friend Class ExcelEarlyBind
                                         mLabel(5) = ForecasterObject.ObjectType
                                     Case 5 '        Asset Balance Ledgers     , 7 Headings,      3 Columns    Year, Balance, Additions, Other Payouts, Not Shown 
                                         mLabel(1) = Temp(0)
-                                        mLabel(4) = Temp(1)
+                                        mLabel(4) = "0"
                                         mLabel(3) = Temp(1)
                                         mLabel(2) = Format(CLng(Temp(2)), "")
                                         mLabel(0) = ForecasterObject.Title
