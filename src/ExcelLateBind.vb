@@ -447,13 +447,13 @@ Friend Class ExcelLateBind
                     .HorizontalAlignment = Excel.Constants.xlCenter
                 ElseIf i < ColWidth.Length Then
                     ' Widths above 1000 are a flag: the width used is the value minus 1000, and
-                    ' the column is justified (xlBoth) instead of centered. For example 1011 gives
+                    ' the column is justified instead of centered. For example 1011 gives
                     ' a justified column 11 wide, while 11 gives a centered one. Columns past the
                     ' end of the array, and every column when no array is passed, get width 30 and
                     ' are centered.
                     If (ColWidth(i) > 1000) Then
                         .ColumnWidth = ColWidth(i) - 1000
-                        .HorizontalAlignment = Excel.Constants.xlBoth
+                        .HorizontalAlignment = Excel.XlHAlign.xlHAlignJustify
                     Else
                         .ColumnWidth = ColWidth(i)
                         .HorizontalAlignment = Excel.Constants.xlCenter
@@ -976,6 +976,8 @@ Friend Class ExcelLateBind
                     Case Else
                         ChartObject = CType(WS.ChartObjects, Excel.ChartObjects).Add(ExcelApp.InchesToPoints(0), ChartTop, ExcelApp.InchesToPoints(6), ExcelApp.InchesToPoints(2.5))
                 End Select
+            Else
+                ChartObject = WS.ChartObjects(1)
             End If
             ExcelChart = ChartObject.Chart
 
