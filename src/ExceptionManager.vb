@@ -110,8 +110,8 @@ Public Class ExceptionManager
     ''' not rethrown, so Publish always goes on.
     ''' </summary>
     Private Shared Sub WriteToLog(ByVal entry As String, ByVal FileName As String)
-        Dim fs As FileStream
-        Dim w As StreamWriter
+        Dim fs As FileStream = Nothing
+        Dim w As StreamWriter = Nothing
 
         Try
             fs = File.Open(FileName, FileMode.Append, FileAccess.Write)
@@ -121,6 +121,12 @@ Public Class ExceptionManager
             w.Close()
             fs.Close()
         Catch ex As Exception
+            If fs IsNot Nothing Then
+                Try
+                    fs.Close()
+                Catch
+                End Try
+            End If
             'Using the error log file failed.
             MyMsgBox(ex.Message & vbNewLine & vbNewLine & "1. WriteToLog.", MsgBoxStyle.Exclamation, "Forecaster", MessageBoxButtons.OK)
         End Try
