@@ -83,7 +83,7 @@ Friend Class ExportManager
         ExportMenu.Tag = ForecasterObject
         ' Results objects have no tree node, so the outline selection is left alone for them.
         Select Case theObjectType
-            Case "planresults", "montecarloresults"
+            Case "planresults", "montecarloresults", "decisionrulesresults"
             Case Else
                 MDIChildOutline.SelectTreeNode(ForecasterObject.MyID)
         End Select
@@ -239,8 +239,9 @@ Friend Class ExportManager
                 ExcelManager.CloseExcelWorksheet()
             End If
             If FormExport.CheckBox5.Checked Then
-                ' If CheckBox2 ran, this is the tree node or parameters item chosen there, not
-                ' necessarily the active window.
+                ' CheckBox2 may have replaced theForecasterObject, so the active window is taken
+                ' again here.
+                theForecasterObject = FormExport.ActiveWindowObject
                 Select Case theForecasterObject.ObjectType
                     Case "montecarloresults"
                         theForecasterObject.ExportSelection(1)
