@@ -36,7 +36,7 @@ Module FileStuff
         If pos >= 0 Then
             Return file_name.Substring(0, pos + 1)
         Else
-            Return file_name
+            Return ""
         End If
     End Function
 
@@ -46,7 +46,7 @@ Module FileStuff
     ''' </summary>
     Function FileNameUnquoted(ByVal file_name As String) As String
         Dim pos As Integer = file_name.LastIndexOf(Chr(34))
-        If pos <> file_name.Length - 1 Then Return file_name
+        If pos < 1 OrElse pos <> file_name.Length - 1 Then Return file_name
         Dim retstring As String = file_name.Substring(0, pos)
         If file_name.Substring(0, 1) <> Chr(34) Then Return file_name
         retstring = retstring.Substring(1, retstring.Length - 1)
