@@ -155,6 +155,19 @@ Partial Friend Class FormDataEntry
                             DataEntry = DataEntryAction.WAITFORBUTTON
                             Exit Select
                         End If
+
+                        ' Both years are checked from the entries before anything is stored in
+                        ' myObject, and the page stays open holding them. Equal years pass; only
+                        ' a payout year earlier than the calculation year is refused.
+                        If DataEntryFieldDefArray(0).FieldAsInteger > DataEntryFieldDefArray(2).FieldAsInteger Then
+                            ShowMsgBox("Your ""Retirement Payout Start Year"" is earlier " _
+                               & "than your ""Calculation Start Year"". Retirement payouts are " _
+                               & "not begun until the calculation start year." & vbCrLf _
+                               & "Please correct this mistake.", MsgBoxStyle.Exclamation, "Forecaster", MessageBoxButtons.OK)
+                            NextStep = DataEntryStep.PROCESSRESPONSE1
+                            DataEntry = DataEntryAction.WAITFORBUTTON
+                            Exit Select
+                        End If
                         'Assign data entry values to DB object after editing
                         'Go to next step
                         myObject.ParameterDataEditChange = False
@@ -179,19 +192,6 @@ Partial Friend Class FormDataEntry
                         IntegerValue = DataEntryFieldDefArray(IntegerI).FieldAsInteger
                         If myObject.PlanPayoutStartYear <> IntegerValue Then myObject.ParameterDataEditChange = True
                         myObject.PlanPayoutStartYear = CShort(IntegerValue)
-
-                        ' Both years are already stored in myObject when this runs, and the page
-                        ' stays open holding them. Equal years pass; only a payout year earlier
-                        ' than the calculation year is refused.
-                        If myObject.PlanCalculationStartYear > myObject.PlanPayoutStartYear Then
-                            ShowMsgBox("Your ""Retirement Payout Start Year"" is earlier " _
-                               & "than your ""Calculation Start Year"". Retirement payouts are " _
-                               & "not begun until the calculation start year." & vbCrLf _
-                               & "Please correct this mistake.", MsgBoxStyle.Exclamation, "Forecaster", MessageBoxButtons.OK)
-                            NextStep = DataEntryStep.PROCESSRESPONSE1
-                            DataEntry = DataEntryAction.WAITFORBUTTON
-                            Exit Select
-                        End If
 
                         IntegerI += 1
                         ' COLA is stored without comparing, so changing only COLA leaves
