@@ -29,7 +29,9 @@ Friend Class FormExport
 
     Private Sub FormExport_FormClosed(sender As Object, e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
 
-        Me.DialogResult = Windows.Forms.DialogResult.Cancel
+        If Me.DialogResult <> Windows.Forms.DialogResult.OK Then
+            Me.DialogResult = Windows.Forms.DialogResult.Cancel
+        End If
     End Sub
 
     Private Sub FormExport_Load(sender As Object, e As EventArgs) Handles MyBase.Load
