@@ -20,7 +20,7 @@ Partial Public Class FormMDI
     ''' </summary>
     Protected Overrides Sub WndProc(ByRef e As System.Windows.Forms.Message)
 
-        If e.Msg = WM_ENDSESSION Then
+        If e.Msg = WM_ENDSESSION AndAlso e.WParam <> IntPtr.Zero Then
             OSexit = True
             CalculationCancelled = True
             Application.Exit()
@@ -222,13 +222,16 @@ Partial Public Class FormMDI
                 s = ex.InnerException.Message & vbCrLf & s
             End If
             MyMsgBox(s, MsgBoxStyle.Exclamation, "Forecaster", MessageBoxButtons.OK)
+            Me.Cursor = Cursors.Default
         Catch ex2 As ApplicationException
             'not expected to happen
+            Me.Cursor = Cursors.Default
             Call ExceptionManager.Publish(ex2)
             Call MyMsgBox(ex2.Message & vbCrLf & vbCrLf & "...MenuItem_Click" _
                 , MsgBoxStyle.Critical, "Forecaster", MessageBoxButtons.OK)
         Catch ex As Exception
             'not expected to happen
+            Me.Cursor = Cursors.Default
             Call ExceptionManager.Publish(ex)
             Call MyMsgBox(ex.Message & vbCrLf & vbCrLf & "...MenuItem_Click" _
                 , MsgBoxStyle.Critical, "Forecaster", MessageBoxButtons.OK)
@@ -272,6 +275,9 @@ Partial Public Class FormMDI
         CalculationResultsInvalid = False
 
         'initialize these module level variables to "empty" strings until the data file path is known
+        Dim PriorDataFilePath As String = DataFilePath
+        Dim PriorFileName As String = CurrentFileName
+        Dim PriorFileNameSansExtension As String = CurrentFileNameSansExtension
         DataFilePath = ""
         ' The names are set before the version 2 prompt because the message text uses them.
         CurrentFileName = FileTitle(TheFileName, False)
@@ -293,8 +299,11 @@ Partial Public Class FormMDI
             message = message & vbCrLf & vbCrLf & "Continue to make a new file" & vbCrLf & "for use with Forecaster version 3?"
             Select Case MyMsgBox(message, MsgBoxStyle.Question, "Forecaster - Open Version 2 File Format?", MessageBoxButtons.OKCancel)
                 Case MsgBoxResult.Cancel
-                    ' The cursor was already reset above, so leaving here needs no further
-                    ' cleanup.
+                    ' The cursor was already reset above; the prior names and data path are
+                    ' put back.
+                    DataFilePath = PriorDataFilePath
+                    CurrentFileName = PriorFileName
+                    CurrentFileNameSansExtension = PriorFileNameSansExtension
                     Exit Sub
                 Case Else
                     FileFormatChange = True
