@@ -467,6 +467,8 @@ Partial Public Class FormMDI
             ExceptionManager.Publish(Ex)
             MyMsgBox(Ex.Message & vbCrLf & vbCrLf & "...MenuItem_Click", MsgBoxStyle.Critical, "Forecaster", MessageBoxButtons.OK)
         Finally
+            ToolStrip1.Enabled = True
+            MenuStrip1.Enabled = True
             ' The progress dialog reference is always cleared, so the next run creates a new one.
             DialogFormProgress = Nothing
         End Try
@@ -514,7 +516,7 @@ Partial Public Class FormMDI
 
             If UseStopWatch Then
                 stpWatch.Stop()
-                elapsedTime = stpWatch.Elapsed.Milliseconds
+                elapsedTime = stpWatch.Elapsed.TotalMilliseconds
             End If
             If TraceYear > 300 Or AllYearsActive Then
                 CloseTrace()
