@@ -88,6 +88,7 @@ Partial Public Class FormMDI
                         MsgBoxStyle.Critical, "Forecaster", MessageBoxButtons.OK)
         Finally
             DialogFormProgress = Nothing '12.18.15
+            SimulationActive = False
         End Try
     End Sub
 
