@@ -98,8 +98,8 @@ Friend Class FormOutline
         TopTVnode.SelectedImageIndex = Indent - 1  ' zero-based images in imagelist
         TopTVnode.Tag = Summary
         ' set up font variables for ignored nodes
-        NormalFontValue = New System.Drawing.Font(TreeView.Font, FontStyle.Regular)
-        StrikeoutFontValue = New System.Drawing.Font(TreeView.Font, FontStyle.Strikeout)
+        If NormalFontValue Is Nothing Then NormalFontValue = New System.Drawing.Font(TreeView.Font, FontStyle.Regular)
+        If StrikeoutFontValue Is Nothing Then StrikeoutFontValue = New System.Drawing.Font(TreeView.Font, FontStyle.Strikeout)
         ' These calls fix the on-screen order of the top-level headings.
         CollectionObjects2TVNodes(TreeView, Indent, TopTVnode, Persons)
         CollectionObjects2TVNodes(TreeView, Indent, TopTVnode, Accounts)
@@ -713,6 +713,7 @@ Friend Class FormOutline
             Dim BadNews As String
             Dim CancelEdit As Boolean
             NewChangesMerged = False  'initially
+            ScrollToSavedTopNode = False
             ' The item itself decides whether this button number means delete.
             If ForecasterObject.IsDeleteButton(ButtonNumber) Then  ' test if user wants to delete drop-down Object'
                 ScrollToSavedTopNode = True
@@ -774,7 +775,7 @@ Friend Class FormOutline
                         DataEntryTargetObject.AaTitle = DataEntryTargetObject.Title
                     Else
                         CancelEdit = True
-                        ScrollToSavedTopNode = False
+                        ScrollToSavedTopNode = True
                         NodeToStartFrom = SavedTopNodeAtStart
                         ' On Cancel, reselect the dragged item if there was one, else the node
                         ' selected before the edit.
