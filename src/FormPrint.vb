@@ -20,7 +20,9 @@ Partial Friend Class FormPrint
     Private Sub FormPrint_FormClosed(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         ' Runs on every close, Cancel included, storing the Preview choice as "True" or "False".
         SaveSetting(AppName:="forecaster", Section:="PrintOptions", Key:="Preview", Setting:=CStr(CheckBox5.Checked))
-        Me.DialogResult = Windows.Forms.DialogResult.Cancel
+        If (Me.DialogResult <> Windows.Forms.DialogResult.OK) Then
+            Me.DialogResult = Windows.Forms.DialogResult.Cancel
+        End If
     End Sub
 
     Private Sub FormPrint_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
