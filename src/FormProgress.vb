@@ -1,6 +1,6 @@
 Public Class FormProgress
     Dim StepCount As Integer
-    Dim Stopwatch As Stopwatch = Nothing
+    Dim Stopwatch As Stopwatch = System.Diagnostics.Stopwatch.StartNew()
 
     Public Sub ShowSimulationProgressControls()
         LabelCalcYear.Visible = False
@@ -33,6 +33,7 @@ Public Class FormProgress
         theProgressBar.Step = 1
         ' Resetting StepCount restarts the show-or-stay-hidden estimate for the new bar.
         StepCount = 0
+        Stopwatch.Restart()
         ' Every progress call returns the cancel flag so the simulation loop can poll it on each
         ' update.
         Return CalculationCancelled
@@ -61,7 +62,7 @@ Public Class FormProgress
                     ' scaled by the number of steps in the bar; for example 400 ms over four steps
                     ' of a 40-step bar gives 4000 ms, which is over three seconds and shows the
                     ' form.
-                    Dim Estimate As Double = CSng(Stopwatch.Elapsed.Milliseconds) * (ProgressBarCalculation.Maximum / ExpectedSteps)
+                    Dim Estimate As Double = CSng(Stopwatch.Elapsed.TotalMilliseconds) * (ProgressBarCalculation.Maximum / ExpectedSteps)
                     If Estimate > 3 * 1000 Then ' if expect > 3 seconds then show
                         Me.Visible = True
                         Application.DoEvents()
