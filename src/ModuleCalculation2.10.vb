@@ -441,7 +441,9 @@ Partial Module ModuleCalculation2
                 If Not BeneficiaryObject Is Nothing Then
                     Dim AnObject1 As PlanItem = ReturnNamedObject(BeneficiaryObject.BeneficiaryName)
                     Dim AnObject2 As PlanItem
-                    If AnObject1.ObjectType = "person" Then
+                    If AnObject1 Is Nothing Then
+                        ErrMessage = "Can't find the beneficiary that you specified."
+                    ElseIf AnObject1.ObjectType = "person" Then
                         If AnObject1.IsASpouse Then
                             IsJoint = True
                             CurrentBeneficiaryAge = CurrentYear - Year(AnObject1.BirthDate)
