@@ -483,7 +483,7 @@ Partial Module ModuleCalculation2
                                             ContingentBeneficiaryAssumedAge = Ages + ExpectedLifetime - 5
                                         Else
                                             Person = ReturnNamedObject(ContingentBeneficiary.BeneficiaryName)
-                                            If Person.ObjectType = "person" Then
+                                            If Person IsNot Nothing AndAlso Person.ObjectType = "person" Then
                                                 ' The beneficiary's age in the year the owner is
                                                 ' expected to die. For example, an owner of 65 with
                                                 ' ExpectedLifetime 20 in 2030 and a beneficiary born
@@ -493,8 +493,8 @@ Partial Module ModuleCalculation2
                                                 ' A beneficiary that is not a person is replaced by
                                                 ' its owner. Only if that is not a person either is
                                                 ' the default age used.
-                                                Person = ReturnNamedObject(Person.Owner)
-                                                If Person.ObjectType = "person" Then
+                                                If Person IsNot Nothing Then Person = ReturnNamedObject(Person.Owner)
+                                                If Person IsNot Nothing AndAlso Person.ObjectType = "person" Then
                                                     ContingentBeneficiaryAssumedAge = CurrentYear + ExpectedLifetime - Year(Person.BirthDate)
                                                 Else
                                                     UseDefault = True
