@@ -62,10 +62,10 @@ Partial Module ModuleCalculation2
                     ' A negative starting value is treated as an empty account.
                     If .YearsStartingBalance < 0 Then .YearsStartingBalance = 0D
                     If .IrrevocableTrust Then
-                        ' The trust basis starts equal to the starting value and then grows by
-                        ' each transfer received in step 26.
-                        OverAllIrrevocableTrustStartValue = .YearsStartingBalance
-                        OverAllIrrevocableTrustBasis = .YearsStartingBalance
+                        ' The trust basis starts as the sum of the trusts' starting values and then
+                        ' grows by each transfer received in step 26.
+                        OverAllIrrevocableTrustStartValue += .YearsStartingBalance
+                        OverAllIrrevocableTrustBasis += .YearsStartingBalance
                     End If
                     '
                     .ReDimGraphLabelText(0)
