@@ -79,6 +79,7 @@ Partial Module ModuleCalculation2
                 ' loop have already done.
                 For Each Payout In PayList.theCollection
                     If Payout.IgnoreNow Then Continue For
+                    m = 0
 
                     'Ways to specify a payout:
                     'A) specify the amount in money terms
