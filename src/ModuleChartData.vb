@@ -68,7 +68,7 @@ Module ModuleChartData
 
             'Build the beginning of the file that goes to the forecastercharts file that Java Scipt asks for
             ChartFileData += "define(function(require) {" + vbCrLf + "'use strict';" + vbCrLf
-            ChartFileData += "return {" + vbCrLf + "filename:'" + FileKey + "'," + vbCrLf
+            ChartFileData += "return {" + vbCrLf + "filename:'" + FileKey.Replace("'", "\'") + "'," + vbCrLf
             ChartFileData += "example: true," + vbCrLf
             ChartFileData += "chartnames: [" + ChartNames + "]," + vbCrLf
             ChartFileData += "chartparms: {parm1: '123', parm2: '123'}," + vbCrLf
@@ -91,7 +91,7 @@ Module ModuleChartData
             'Create the memory image of the one-record forecastercharts file that is delivered when the user asks for the next file
             'var examplechartdata = {
             'The forecaster file is delivered one object at a time
-            TempChartData = "'" + filename(0) + "': {'name': '" + filename(0) + "', 'content':" + TempChartData
+            TempChartData = "'" + filename(0).Replace("'", "\'") + "': {'name': '" + filename(0).Replace("'", "\'") + "', 'content':" + TempChartData
             ' "}}," closes the content and the named entry. The comma lets the next plan's entry
             ' follow.
             TempChartData += "}}," + vbCrLf
@@ -242,8 +242,13 @@ Module ModuleChartData
                     JSON += "['" + cells(0) + "','" + cells(1) + "','" +
                       cells(2).Replace("'", "\'") + "']"
                     If i < highLimit - 1 Then
-                        cells = Split(DataArray(i + 1) + vbTab, vbTab)
-                        If cells.Length = 4 Then JSON += ","
+                        For j As Integer = i + 1 To highLimit - 1
+                            cells = Split(DataArray(j) + vbTab, vbTab)
+                            If cells.Length = 4 Then
+                                JSON += ","
+                                Exit For
+                            End If
+                        Next
                     End If
                     JSON += vbCrLf
                     '(The above condition "If cells.Count = 4" is true when the next line comes from the next year)
