@@ -405,6 +405,7 @@ Module ModuleDataEntryRoutines
             blank.Text = ""
             ContainerObject.Controls.Add(blank)
         End If
+        LayOutControls = NextTop
     End Function
     '
 	Friend Function TestDataEntered(ByVal myObject As PlanItem,
@@ -1659,7 +1660,8 @@ ErrorReset:
         Dim drawnLength As Integer = 0
         Dim lineNos As Integer = 0
         ' desWidth must be positive, because the Bitmap needs a non-zero size.
-        Dim aGraphic As Graphics = Graphics.FromImage(New Bitmap(2 * desWidth, desWidth))
+        Dim aBitmap As New Bitmap(2 * desWidth, desWidth)
+        Dim aGraphic As Graphics = Graphics.FromImage(aBitmap)
         Dim actualSize As New SizeF
         Dim calculatedSize As New SizeF
 
@@ -1703,6 +1705,8 @@ ErrorReset:
         ' least one character long, because Substring(0, 1) throws on an empty string.
         actualSize = aGraphic.MeasureString(text.Substring(0, 1), font)
         MeasureStringSizeF = New SizeF(desWidth, lineNos * actualSize.Height)
+        aGraphic.Dispose()
+        aBitmap.Dispose()
 
     End Function
     '
@@ -1712,7 +1716,8 @@ ErrorReset:
         'FORMWIDTH is the maximum width of a string
         Dim MaxWidth As Integer = FORMWIDTH
         Dim MaxHeight As Integer = IMAGELEFTMARGIN
-        Dim graphicsObj As Graphics = Graphics.FromImage(new Bitmap(MaxWidth, MaxHeight))
+        Dim bitmapObj As New Bitmap(MaxWidth, MaxHeight)
+        Dim graphicsObj As Graphics = Graphics.FromImage(bitmapObj)
         Dim strFormat As New StringFormat()
         Dim rectF As New RectangleF(0, 0, 1000, 1000)
         Dim ranges() As CharacterRange = {New CharacterRange(0, text.Length)}
@@ -1722,6 +1727,9 @@ ErrorReset:
         ' Measure string.
         rectF = graphicsObj.MeasureCharacterRanges(text, font, rectF, strFormat)(0).GetBounds(graphicsObj)
         ' One pixel is added to the right edge of the measured range to give the returned width.
+        strFormat.Dispose()
+        graphicsObj.Dispose()
+        bitmapObj.Dispose()
         Return rectF.Right + 1  ' use 1 for pixels wide this way
     End Function
     '
