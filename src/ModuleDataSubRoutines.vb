@@ -468,6 +468,8 @@ FoundItsReturnValue: 'from Person with error in this subroutine
             Next Person
         End If
 
+        On Error GoTo 0
+
         'It is mandatory that the plan contains principals and sources of payout funds.
 
         If PrincipalTotal = 0 Then
@@ -1040,11 +1042,12 @@ Exit_TestForPersonIsSourceOfPayoutFunds:
         'If the owner of an asset is not a person, then walk up the tree of owners and accumulate the
         'IsASourceOfPayoutFunds balances.
 
-        While TestObject IsNot Nothing AndAlso TestObject.ObjectType <> "person"
+        Dim VisitedObjects As New System.Collections.Generic.HashSet(Of PlanItem)
+        While TestObject IsNot Nothing AndAlso TestObject.ObjectType <> "person" AndAlso VisitedObjects.Add(TestObject)
             TestObject = ReturnNamedObject(TestObject.Owner)
         End While
 
-        If TestObject IsNot Nothing AndAlso TestObject.IsASourceOfPayoutFunds Then
+        If TestObject IsNot Nothing AndAlso TestObject.ObjectType = "person" AndAlso TestObject.IsASourceOfPayoutFunds Then
             Return True
         End If
         Return False
@@ -1065,7 +1068,9 @@ Exit_TestForPersonIsSourceOfPayoutFunds:
     ''' </summary>
     Public Function GetTextMetricsSizeF(ByVal SourceObject As Object, ByVal SourceText As String) As SizeF
         'Return size data of a given text
-        Return SourceObject.CreateGraphics().MeasureString(SourceText, SourceObject.Font)
+        Using TextGraphics As Graphics = SourceObject.CreateGraphics()
+            Return TextGraphics.MeasureString(SourceText, SourceObject.Font)
+        End Using
     End Function
 
 #End Region
