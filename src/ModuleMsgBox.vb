@@ -124,6 +124,8 @@ Module ModuleMsgBox
     ''' a new hook overwrites the previous one.
     ''' </summary>
     Public hHook As Integer
+    ' Held here so the hook procedure stays alive while native code may call it.
+    Private hookProc As SubClassProcDelegate
     Public Declare Function GetCurrentThreadId Lib "kernel32" Alias "GetCurrentThreadId" () As Integer
 
     Public Declare Function SetWindowsHookEx Lib "user32" Alias "SetWindowsHookExA" (
@@ -176,7 +178,7 @@ Module ModuleMsgBox
         If Not RunningCalculations Then
             ' DialogResult and MsgBoxResult use the same numbers for Ok, Cancel, Abort, Retry,
             ' Ignore, Yes and No, so the result converts directly.
-            Result = MessageBox.Show(Msg, Caption, Buttons)
+            Result = MessageBox.Show(Msg, Caption, Buttons, CType(CInt(Style) And &H70, MessageBoxIcon))
         End If
         Return Result
     End Function
@@ -200,14 +202,16 @@ Module ModuleMsgBox
         MsgBox("I'm at the default location (center of screen). ", MsgBoxStyle.RetryCancel, "This is my caption")
 
         ' Set the hook
-        hHook = SetWindowsHookEx(WH_CBT, AddressOf WinProc2, myHwnd, myThreadId)
+        hookProc = AddressOf WinProc2
+        hHook = SetWindowsHookEx(WH_CBT, hookProc, myHwnd, myThreadId)
 
         ' Call MsgBox at modified location (owner window's center) 
         MsgBox("I'm at the center of my owner window." & Environment.NewLine & "And this is my default color.", MsgBoxStyle.AbortRetryIgnore, "This is my caption")
 
         ' WinProc2 has already unhooked itself when the previous box was activated, so a new hook
         ' is needed for this box.
-        hHook = SetWindowsHookEx(WH_CBT, AddressOf WinProc1, myHwnd, myThreadId)
+        hookProc = AddressOf WinProc1
+        hHook = SetWindowsHookEx(WH_CBT, hookProc, myHwnd, myThreadId)
         Result = MsgBox("I'm at the top left hand corner of the screen." & Environment.NewLine & "And this messagebox demonstrates how it stretches vertically." & Environment.NewLine & "Line 3." & Environment.NewLine & "Line 4" & Environment.NewLine & "Line 5" & Environment.NewLine & "Line 6" & Environment.NewLine & "Line 7" & Environment.NewLine & "Line 8" & Environment.NewLine & "Line 9", MsgBoxStyle.YesNoCancel, "This is my caption")
     End Sub
 
