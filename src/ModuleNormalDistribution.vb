@@ -68,6 +68,7 @@ Module ModuleNormalDistribution
             Randomize(Number)
             RandomObjectSeed(CInt(Number))
         Else
+            Rnd(Number)
             Randomize(CDbl(Number))
             RandomObjectSeed(CInt(-Number))
         End If
