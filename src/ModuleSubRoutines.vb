@@ -318,8 +318,8 @@ Module ModuleSubRoutines
     Public Sub CenterForm(ByVal x As System.Windows.Forms.Form)
 
         ' Centers on the screen that holds the form. Only the location changes; the size is kept.
-        x.SetBounds((Screen.GetBounds(x).Width / 2) - (x.Width / 2),
-                   (Screen.GetBounds(x).Height / 2) - (x.Height / 2),
+        x.SetBounds(Screen.GetBounds(x).Left + (Screen.GetBounds(x).Width / 2) - (x.Width / 2),
+                   Screen.GetBounds(x).Top + (Screen.GetBounds(x).Height / 2) - (x.Height / 2),
                     x.Width, x.Height, BoundsSpecified.Location)
 
     End Sub
