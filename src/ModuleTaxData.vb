@@ -345,7 +345,7 @@ Module ModuleTaxData
               desiredtaxrate = 0
             ElseIf .TaxExemptState AndAlso fedrate >= 0 Then
               desiredtaxrate = fedrate
-            ElseIf .TaxExemptFed AndAlso staterate > 0 Then
+            ElseIf .TaxExemptFed AndAlso staterate >= 0 Then
               desiredtaxrate = staterate
             Else
               desiredtaxrate = plantaxrate
@@ -385,6 +385,7 @@ Module ModuleTaxData
         If pchange Is Nothing OrElse .CapitalGainsTax < 0 Then
           If InDevEnv() Then : Stop : End If
         End If
+        If pchange Is Nothing Then Return thetax
 
         If .CapitalGainsTax >= 0 Then
           thetax = .CapitalGainsTax
