@@ -97,6 +97,7 @@ Module ModuleTraceFile
             FormMDI.EnableViewTraceToolStripMenuItem()
         Catch ex As Exception
             TraceOff = True
+            AllYearsActive = False
             ExceptionManager.Publish(ex)
             MyMsgBox(ex.Message & vbCrLf & vbCrLf & "1. Stopping trace.", MsgBoxStyle.Exclamation, "Forecaster", MessageBoxButtons.OK)
         End Try
@@ -216,7 +217,7 @@ Module ModuleTraceFile
         InitializeTrace(True)
         ' Forces writing on even when InitializeTrace returned early because an all-years file was
         ' already open.
-        TraceOff = False
+        If AllYearsActive Then TraceOff = False
         TraceAllYears = True
     End Sub
     ''' <summary>
@@ -329,6 +330,10 @@ Module ModuleTraceFile
                 ' 4.0.7.0 solves a problem when new case is opened
                 ' after new Error Log File is deleted.
                 If Not ErrorLogFileOpen Then InitializeErrorLog()
+                If ErrorLogFileDisabled Then
+                    If Msg.Length > 0 Then FormMDI.DisplayModalErrorMsg(Msg)
+                    Exit Sub
+                End If
                 If Msg.Length = 0 Then
                     eWrite.WriteLine()
                 Else

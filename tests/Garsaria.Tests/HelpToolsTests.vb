@@ -179,8 +179,10 @@ Public Class HelpToolsTests
         Assert.Equal({"Bad entry for year value", "Bad entry for year value"}, Boxes)
         Assert.Equal(2030, Garsaria.TraceYear)
 
-        ' The main window's start turns the sample-file run off, and with it the trace's silence.
+        ' As the program starts: its error log named, and the main window's start turning the
+        ' sample-file run off, and with it the trace's silence.
         TestBaseSampleFiles.DoTestBaseSampleFiles = False
+        Globals.ErrorLogFile = IO.Path.Combine(IO.Path.GetTempPath(), "HelpToolsTests-ErrorLog.txt")
         Assert.True(MDI.CalculateForecast())
         Dim TraceFile = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "ForecasterTrace-2030.txt")
         Assert.Equal(TraceFile, Garsaria.TraceFile)
