@@ -131,7 +131,8 @@ Public Class ParmChange : Implements IComparable
 		If InflationApplied And UnifiedCreditTaxExemption >= 0 AndAlso UnifiedCreditExemptionIndexRate >= 0 AndAlso Not FirstYear Then UnifiedCreditTaxExemption = Math.Round(UnifiedCreditTaxExemption * (1 + UnifiedCreditExemptionIndexRate), 0)
 		If InflationApplied AndAlso LivingExpenseAdjusted >= 0 AndAlso InflationRate >= 0 AndAlso Not FirstYear Then
 			LivingExpenseAdjusted = Math.Round(LivingExpenseAdjusted * (1 + InflationRate), 0)
-		ElseIf SourceObject.LivingExpenseAdjusted >= 0 Then
+		End If
+		If SourceObject.LivingExpenseAdjusted >= 0 Then
 			LivingExpenseAdjusted = SourceObject.LivingExpenseAdjusted
 		End If
 		If SourceObject.EffectiveYear >= 0 Then EffectiveYear = SourceObject.EffectiveYear
