@@ -126,9 +126,11 @@ With AcctObject
             If ForTheRecord Then
               MissingBeneficiaryMsg(AcctObject, CurrentYear)
               If CalculationCancelled Then
+                If TraceSwitchPensionIncomeIndexing Then TraceClosed()
                 Return PensionIncome
               End If
             Else
+              If TraceSwitchPensionIncomeIndexing Then TraceClosed()
               Return PensionIncome
             End If
           End If
@@ -233,8 +235,8 @@ With AcctObject
                 & FormatDollars(PensionIncome.CurrentPayment, "###,###,###,##0"))
         End If
       End If ' annutiy
-      ' Tax and net payment are fixed here; the beneficiary checks below that zero CurrentPayment
-      ' do not change them.
+      ' Tax and net payment are fixed here; they are cleared at the end if the beneficiary checks
+      ' below zero CurrentPayment.
       PensionIncome.TaxPayment = GetTaxAmountOnPayoutAndAdjustCostBasis(IncomeSourceOwner.Pension, PensionIncome.CurrentPayment, CurrentYear, _
                                                                         AcctObject, False, True, -1D)
       PensionIncome.NetPayment = PensionIncome.CurrentPayment - PensionIncome.TaxPayment
@@ -314,6 +316,11 @@ With AcctObject
       End If
     End If
     
+    If PensionIncome.CurrentPayment = 0 Then
+      PensionIncome.TaxPayment = 0
+      PensionIncome.NetPayment = 0
+    End If
+
     ' This is an empty string when nobody is paid this year.
     PensionIncome.CurrentBeneficialOwner = .CurrentBeneficialOwner
   End If
