@@ -411,6 +411,8 @@ Partial Friend Class PlanItem
                         ReadVB6Archive.GetProperty(fileNumber, IsSpecifiedPayoutSequence)
                         If ilimit <= 11 Then
                             readSuccessful = True
+                        Else
+                            readSuccessful = True
                         End If
                     End If
                 End If
