@@ -46,12 +46,14 @@ Partial Friend Class PlanItem
       ' Collections export their data table for any selection index and return here, so they never
       ' reach the second Select.
       Case "collection"
+        tSheet = Title
         Select Case CollectionType
           Case "person", "annuity", "account", "insurance", "ira", "pension"
             tData = Title
           Case "beneficiary", "transfer", "deposit", "cost", "withdrawal", "parameterchange"
             ' Instruction collections are prefixed with the parent's title, such as "Parent -
             ' Title".
+            tSheet = Parent.Title & " - " & Title
             tData = ExportManager.FormatSheetTitle(Parent.Title & " - " & Title)
           Case Else
             tData = Title
