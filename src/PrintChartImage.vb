@@ -77,14 +77,12 @@ Friend Class PrintChartImage
             r.Height = r.Height - TopSpace
 
 
-            ' The destination starts 30 units right and TopSpace down, while the source keeps the
-            ' full margin width. For a 650x900 margin with TopSpace 50, a 650x850 slice is drawn
-            ' into 620x850.
+            ' The destination starts 30 units right and TopSpace down and keeps the slice's size.
+            ' For a 650x900 margin with TopSpace 50, a 650x850 slice is drawn into 650x850.
             Dim DestR As Rectangle = e.MarginBounds
             DestR.X += xLeftMargin
             DestR.Y += TopSpace ' Shift for text in top
             DestR.Height = DestR.Height - TopSpace
-            DestR.Width = DestR.Width - xLeftMargin
 
 
             g.DrawImage(TheImage, DestR, r, GraphicsUnit.Pixel)
@@ -94,8 +92,8 @@ Friend Class PrintChartImage
             If TheImage.Height - _scrollBarHeight > r.Bottom OrElse TheImage.Width - _scrollBarWidth > r.Right Then
                 e.HasMorePages = True
             Else
-                ' Clearing the flag here also leaves the last page without a number, because the
-                ' page number check below runs after it.
+                ' Clearing the flag hands the page back to PrintManager.PrintPageEvent, which goes
+                ' on with it and numbers it.
                 PrintManager.PrintingChartImageNow = False
                 ' Height left from the top of the last slice, e.g. a 2000 pixel image with the
                 ' slice starting at 1802 gives 198.
