@@ -21,7 +21,8 @@ Public Class PrintTreeview
             Dim G = e.Graphics
             Dim ImageSectionRectangle As Rectangle =
                 New Rectangle(PrintManager.ImageLastPrintPosition,
-                              e.MarginBounds.Size)
+                              New Size(e.MarginBounds.Width - LeftMargin,
+                                       e.MarginBounds.Height - TopSpace))
 
             'Determine Amount Of Image Left To Be Printed
             Dim PageRectangle As Rectangle = e.MarginBounds
@@ -88,7 +89,7 @@ Public Class PrintTreeview
                 PageNumberString = PrintManager.PageNumber.ToString _
                 (System.Globalization.NumberFormatInfo.CurrentInfo)
 
-                Dim PageNumberFont As New Font(FontFamily.GenericSansSerif, 10)
+                Using PageNumberFont As New Font(FontFamily.GenericSansSerif, 10)
                 Dim PageNumberSize As SizeF = G.MeasureString(PageNumberString, PageNumberFont)
 
                 Dim PageCenter As New PointF(e.PageBounds.Width / 2,
@@ -100,6 +101,7 @@ Public Class PrintTreeview
 
                 G.DrawString(PageNumberString, PageNumberFont, PageNumberFontBrush,
                          PageNumberCorner)
+                End Using
 
             End If
 
@@ -187,20 +189,30 @@ Public Class PrintTreeview
     '''''''' This function calls CreateCompatibleBitmap
     Declare Function CreateCompatibleBitmap Lib "Gdi32" (ByVal hDC As Integer, ByVal width As Integer, ByVal height As Integer) As Integer
 
+    Private Declare Function DeleteObject Lib "Gdi32" (ByVal hObject As IntPtr) As Integer
+
+    Private Declare Function SendPrintMessage Lib "user32" Alias "SendMessageA" (ByVal hwnd As IntPtr,
+                                                                    ByVal wMsg As Integer,
+                                                                    ByVal wParam As IntPtr,
+                                                                    ByVal lParam As Integer) As Integer
+
 
     Private Shared Function GetImage(ByVal handle As IntPtr, ByVal width As Integer, ByVal height As Integer) As Image
 
         Dim hDC As IntPtr = GetDC(IntPtr.Zero)
 
-        Dim bmpImage As Bitmap = Bitmap.FromHbitmap(New IntPtr(CreateCompatibleBitmap(hDC, width, height)))
+        Dim hBmp As New IntPtr(CreateCompatibleBitmap(hDC, width, height))
+        Dim bmpImage As Bitmap = Bitmap.FromHbitmap(hBmp)
+        DeleteObject(hBmp)
 
         Dim g As Graphics = Graphics.FromImage(bmpImage)
 
         Dim thDC As IntPtr = g.GetHdc
 
-        Dim result As Integer = SendMessage(handle, &H318, thDC, 22)
+        Dim result As Integer = SendPrintMessage(handle, &H318, thDC, 22)
 
         g.ReleaseHdc(thDC)
+        g.Dispose()
 
         ReleaseDC(IntPtr.Zero, hDC)
 
@@ -211,15 +223,18 @@ Public Class PrintTreeview
 
         Dim hDC As IntPtr = GetDC(IntPtr.Zero)
 
-        Dim bmpImage As Bitmap = Bitmap.FromHbitmap(New IntPtr(CreateCompatibleBitmap(hDC, width, height)))
+        Dim hBmp As New IntPtr(CreateCompatibleBitmap(hDC, width, height))
+        Dim bmpImage As Bitmap = Bitmap.FromHbitmap(hBmp)
+        DeleteObject(hBmp)
 
         Dim g As Graphics = Graphics.FromImage(bmpImage)
 
         Dim thDC As IntPtr = g.GetHdc
 
-        Dim result As Integer = SendMessage(handle, &H318, thDC, 22)
+        Dim result As Integer = SendPrintMessage(handle, &H318, thDC, 22)
 
         g.ReleaseHdc(thDC)
+        g.Dispose()
 
         ReleaseDC(IntPtr.Zero, hDC)
 
