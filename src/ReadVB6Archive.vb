@@ -678,7 +678,7 @@ Module ReadVB6Archive
     ' different offsets.
     FilePosition += 4
     FileGet(fileNumber, propVarType)
-    If ActualItemType <> ExpectedItemType Then
+    If propVarType <> ExpectedItemType Then
       RemoveAllObjects()
       Throw New ForecasterException("File: " & FilePathName & vbNewLine & "Error4 in BuildObjectsFromVB6ArchiveFile. Not at a property at file position=x" & Hex(FilePosition))
     End If

@@ -359,7 +359,7 @@ Public Class FilesTests
     End Sub
 
     Private Shared Sub Prop(w As BinaryWriter, vartype As Integer, value As Object)
-        w.Write(vartype) : w.Write(0S)
+        w.Write(vartype) : w.Write(CShort(vartype))
         Select Case vartype
             Case I2 : w.Write(CShort(value))
             Case R4 : w.Write(CSng(value))
