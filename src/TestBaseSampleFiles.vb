@@ -190,8 +190,8 @@ Module TestBaseSampleFiles
                 End If
             Next ' next file
         Catch ex As Exception
-            ' Outside the development environment a failure ends the test with nothing reported.
-            If InDevEnv() Then Stop
+            ' Outside the development environment a failure is passed on to the caller.
+            If InDevEnv() Then Stop Else Throw
         End Try
     End Sub
     ''' <summary>
@@ -204,15 +204,15 @@ Module TestBaseSampleFiles
             ' test the program with all base sample files
             Dim status = TestEachFile()
             If Not status Then
-                If InDevEnv() Then Stop
+                If InDevEnv() Then Stop Else Throw New ForecasterException("Fail: " & BaseSampleFileName & " unsuccessful CalculateForecast in first pass.")
             End If
             ' Reload the program again to insure no left over errors.
             status = TestEachFile()
             If Not status Then
-                If InDevEnv() Then Stop
+                If InDevEnv() Then Stop Else Throw New ForecasterException("Fail: " & BaseSampleFileName & " unsuccessful CalculateForecast in second pass.")
             End If
         Catch ex As Exception
-            If InDevEnv() Then Stop
+            If InDevEnv() Then Stop Else Throw
         End Try
     End Sub
     ''' <summary>
