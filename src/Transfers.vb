@@ -550,6 +550,7 @@ Exit_Function:
 					'   There is no available capital gain to transfer.
 					Trace(CurrentYear, SourceObject.Title & ": Attempted transfer when no net realized gain is available")
 					SourceObject.LogJournalEntry(CShort(CurrentYear), 0D, "Attempted transfer of income when no net realized gain is available")
+					If TraceSwitchXferGiftAccounting Then TraceClosed()
 					Exit Sub
 				Else
 					'   Do not adjust this value for tax effects. NetRealizedGain is a before-tax amount
@@ -564,6 +565,7 @@ Exit_Function:
 					'   There is no available income to transfer.
 					Trace(CurrentYear, SourceObject.Title & ": Attempted transfer when no income is available")
 					SourceObject.LogJournalEntry(CShort(CurrentYear), 0D, "Attempted transfer of income when no income is available")
+					If TraceSwitchXferGiftAccounting Then TraceClosed()
 					Exit Sub
 				Else
 					' This is net of income tax, rounded to whole dollars. For example, 5,000 of
@@ -981,7 +983,9 @@ NextPerson:
 				For Each GiftDetailsObject In TransferDetails.GiftDetailsCollection
 					' TotalExcessGiftAmount is only tested against zero below, so what matters is
 					' whether any excess exists, not the size of the sum.
-					TotalExcessGiftAmount += GrantorObject.DeathTaxData.TheYearEndExcessGiftAmount
+					If GrantorObject IsNot Nothing Then
+						TotalExcessGiftAmount += GrantorObject.DeathTaxData.TheYearEndExcessGiftAmount
+					End If
 					TotalDeliveryAmount += GiftDetailsObject.GrantorDeliveredAmount
 					If JointGrantorObject IsNot Nothing Then
 						TotalExcessGiftAmount += JointGrantorObject.DeathTaxData.TheYearEndExcessGiftAmount
@@ -1093,7 +1097,9 @@ NextPerson:
 						TaxesDueText = "- no excess gift tax"
 					Else
 						TaxesDueText = "- year end excess gift tax shown below"
-						ExcessGiftTaxAmount = Round(GrantorObject.DeathTaxData.TheYearEndExcessGiftAmount * GetGiftTaxRate(CurrentYear), 0)
+						If GrantorObject IsNot Nothing Then
+							ExcessGiftTaxAmount = Round(GrantorObject.DeathTaxData.TheYearEndExcessGiftAmount * GetGiftTaxRate(CurrentYear), 0)
+						End If
 						If JointGrantorObject IsNot Nothing Then
 							JointExcessGiftTaxAmount = Round(JointGrantorObject.DeathTaxData.TheYearEndExcessGiftAmount * GetGiftTaxRate(CurrentYear), 0)
 						End If
