@@ -95,7 +95,7 @@ Public Class WebSite
                 Case "IRAs"
                     Url = PageUrl + "kbiras.html"
                 Case "LongTerm"
-                    Url = PageUrl + "kblongtermrealizedgain"
+                    Url = PageUrl + "kblongtermrealizedgain.html"
                 Case "Annuity"
                     Url = PageUrl + "kbannuities.html"
                 Case "Pension"
