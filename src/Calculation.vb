@@ -579,13 +579,15 @@ ExitRoutine:
             If InDevEnv() Then Stop
           Else
             PartnerObject = ReturnNamedObject(BeneficiaryObject.BeneficiaryName)
-            If PartnerObject.ObjectType = "person" Then
+            If PartnerObject Is Nothing Then
+              If InDevEnv() Then Stop
+            ElseIf PartnerObject.ObjectType = "person" Then
 
               BeneficiaryAge = CurrentYear - Year(PartnerObject.BirthDate)
 
             Else 'trust
               PersonObject = ReturnNamedObject(PartnerObject.Owner)
-              If PersonObject.ObjectType = "person" Then
+              If PersonObject IsNot Nothing AndAlso PersonObject.ObjectType = "person" Then
 
                 BeneficiaryAge = CurrentYear - Year(PersonObject.BirthDate)
 

@@ -41,10 +41,10 @@ Partial Module ModuleCalculation2
       Dim b As PlanItem
       Dim BeneficiaryIsTheSpouse As Boolean
 
-      ' b is used without a Nothing check, so BeneficiaryName must name an existing item.
+      ' A name that matches no item leaves b Nothing; such a beneficiary is not the spouse.
       b = ReturnNamedObject(BeneficiaryObject.BeneficiaryName)
       BeneficiaryIsTheSpouse = False
-      If b.ObjectType = "person" Then
+      If b IsNot Nothing AndAlso b.ObjectType = "person" Then
          If b.IsASpouse Then
             BeneficiaryIsTheSpouse = True
          End If
