@@ -607,6 +607,7 @@ Module ObjectRoutines
             If SubjectObject.ObjectType = "insurance" Then .ObjectIsInsurancePolicy = True
             theOwnerObject = SubjectObject 'this is the object carrying the initial owner data
             JointOwnerExists = False
+            Dim VisitedOwners As New HashSet(Of PlanItem)
             ' This loop follows the ownership chain. A person or an irrevocable trust account ends
             ' it, and so does a Third Party owner when joint owners allow it. Any other owner
             ' becomes the next object, and its beneficial owner (or its owner when that is blank)
@@ -648,6 +649,12 @@ Module ObjectRoutines
                         .OwnerNotFoundErrMsg = "Unable to find owner " & theOwnerTitle & " of " & SubjectObject.Title & "."
                         Exit Do
                     End If
+                End If
+                ' Owners that own each other would lead round the chain forever.
+                If Not VisitedOwners.Add(theOwnerObject) Then
+                    .OwnerNotFound = True
+                    .OwnerNotFoundErrMsg = "Unable to find owner " & theOwnerTitle & " of " & SubjectObject.Title & "."
+                    Exit Do
                 End If
                 ' From here on, not-found messages also name the intermediate object, e.g. "owner
                 ' X of Trust A, the owner of Subject".
