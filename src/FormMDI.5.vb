@@ -33,10 +33,13 @@ Partial Public Class FormMDI
             Dim msg As String = FEx.Message
             If Not FEx.InnerException Is Nothing Then msg = FEx.InnerException.Message & vbCrLf & msg
             MyMsgBox(msg, MsgBoxStyle.Exclamation, "Forecaster", MessageBoxButtons.OK)
+            Me.Cursor = Cursors.Default
         Catch App_Error As ApplicationException
+            Me.Cursor = Cursors.Default
             ExceptionManager.Publish(App_Error)
             Call MyMsgBox(App_Error.Message & vbCrLf & vbCrLf & "1. FormMDI_DragDrop", MsgBoxStyle.Critical, "Forecaster", MessageBoxButtons.OK)
         Catch Ex As Exception
+            Me.Cursor = Cursors.Default
             ExceptionManager.Publish(Ex)
             Call MyMsgBox(Ex.Message & vbCrLf & vbCrLf & "2. FormMDI_DragDrop", MsgBoxStyle.Critical, "Forecaster", MessageBoxButtons.OK)
         End Try
@@ -605,6 +608,7 @@ Partial Public Class FormMDI
             MyMsgBox(Ex.Message & vbCrLf & vbCrLf & "...MenuItem_Click", MsgBoxStyle.Critical, "Forecaster", MessageBoxButtons.OK)
         Finally
             DialogFormProgress = Nothing
+            SimulationActive = False
         End Try
     End Sub
 

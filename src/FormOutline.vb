@@ -447,7 +447,7 @@ Friend Class FormOutline
     Protected Overrides Sub WndProc(ByRef m As System.Windows.Forms.Message)
         ' At Windows session end, OSexit makes FormClosing offer Yes/No only, since the session
         ' cannot be cancelled from here. It also stops any running calculation.
-        If m.Msg = WM_ENDSESSION Then
+        If m.Msg = WM_ENDSESSION AndAlso m.WParam <> IntPtr.Zero Then
             OSexit = True
             CalculationCancelled = True  '1/3/08
             Application.Exit()
