@@ -175,6 +175,24 @@ Public Class CalculationTests
     End Sub
 
     <Fact>
+    Public Sub APlanWithoutASourceOfExpenseFundsIsRefused()
+        ' Outside a debugger the checks once ran under On Error Resume Next, so their own refusal
+        ' was skipped and the plan was calculated.
+        Dim MDI = OpenOutline(TestPlans.PlanXml(IraXml).Replace("<isasourceofpayoutfunds>True<", "<isasourceofpayoutfunds>False<"))
+        Try
+            Dim Boxes As New List(Of String)
+            WhileAnswering(Sub(F As Form)
+                               Boxes.Add(BoxText(F))
+                               F.Close()
+                           End Sub, Sub() MDI.CalculateForecastToolStripMenuItem.PerformClick())
+            Assert.StartsWith("There are no persons defined as ""Source Of Expense Funds""", Boxes.Single)
+            Assert.Empty(MDI.MdiChildren.OfType(Of FormDisplay))
+        Finally
+            CloseOutline()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AFailedRunStopsSuppressingMessages()
         ' Message boxes are held back only while the engine runs. A run that ends in an exception
         ' (here a Monte Carlo trial started without its progress window) once left them held back
@@ -215,6 +233,12 @@ Public Class CalculationTests
             Assert.Equal(Spouse = "1965", IRAs.Item(1).JointLifeExpectancyWithSpouseOption)
             If Spouse = "1955" Then Assert.True(Done) : Assert.Contains(vbTab & "4,367" & vbTab, Row(IRAs.Item(1), 2025))
         Next
+        ' A beneficiary whose name matches no item leaves the owner's table in use, and the run goes on.
+        Dim Unnamed = PlanFor("1950-03-15", IraXml.Replace("</startingvalue>", "</startingvalue><beneficiaries><beneficiary><beneficiarypercent>1</beneficiarypercent></beneficiary></beneficiaries>"))
+        Dim Ran As Boolean
+        WhileAnswering(Sub(F As Form) F.Close(), Sub() Ran = Calculate(Unnamed))
+        Assert.True(Ran)
+        Assert.Contains(vbTab & "4,367" & vbTab, Row(IRAs.Item(1), 2025))
     End Sub
 
     <Fact>
@@ -232,6 +256,14 @@ Public Class CalculationTests
             ' The other pension is taxed in full: 20% of it.
             Assert.Equal(Format(CInt(Test(0)) / 5, "###,##0"), Row(Item(Pensions, "Work"), 2025).Split(vbTab(0))(2))
         Next
+    End Sub
+
+    <Fact>
+    Public Sub AFederallyExemptAccountIsTaxedAtTheStateRateOnly()
+        ' With a state rate of 0 the account once fell through to the plan's whole rate.
+        Assert.True(Calculate(TestPlans.PlanXml("<accounts><account><title>Bonds</title><initialowner>Pat</initialowner><startingvalue>1000</startingvalue><taxnormal>False</taxnormal><taxexemptfed>True</taxexemptfed></account></accounts>",
+            "<yourfederaltaxrate>0.2</yourfederaltaxrate><yourstatetaxrate>0</yourstatetaxrate>")))
+        Assert.Equal(0D, GetOrdinaryIncomeTaxRate(2025, Item(Accounts, "Bonds")))
     End Sub
 
     <Fact>

@@ -210,9 +210,16 @@ Public Class FilesTests
     <Fact>
     Public Sub OpenConvertsAVersion2Archive()
         Unchanged()
+        Dim kept = PlainFile("kept.xml")
+        Mdi.OpenAndReadFile(kept)
         Dim old = Path.Combine(Dir, "Old.For")
         WriteVersion2Archive(old)
         Dim oldBytes = File.ReadAllBytes(old)
+        ' Cancel at the conversion prompt keeps the open plan under its own name and folder.
+        Replies.Enqueue("Cancel")
+        Mdi.OpenAndReadFile((old))
+        Assert.Equal(kept, DataFilePath & CurrentFileName)
+        Assert.Equal("kept", CurrentFileNameSansExtension)
         Mdi.OpenAndReadFile((old))  ' by value: the name passed in is changed to Old.frc
         Assert.Contains(Messages, Function(m) m.Contains("created in the previous version 2"))
         ' Read from the .For file itself (S2), deposits included (model 5.2).
