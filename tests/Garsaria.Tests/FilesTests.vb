@@ -135,7 +135,7 @@ Public Class FilesTests
         Assert.NotNull(MDIChildOutline)
         Assert.Equal("Forecaster " & VersionCaption & " - [Untitled]", Mdi.Text)
         Assert.False(Mdi.DataIsChanged)
-        ' With no recent files the save folder is My Documents itself (S4).
+        ' With no recent files the save folder is My Documents itself.
         Assert.Equal(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments) & Path.DirectorySeparatorChar, DataFilePath)
     End Sub
 
@@ -147,11 +147,11 @@ Public Class FilesTests
         Assert.Empty(Messages)
         Assert.Equal("Forecaster " & VersionCaption & " - [plain.xml]", Mdi.Text)
         Assert.Contains("007", TreeText())
-        ' The tree build leaves empty instruction lists in place (model 5.1).
+        ' The tree build leaves empty instruction lists in place.
         Assert.NotNull(IRAs.Item(1).Deposits)
         Assert.Equal(f, Mru.GetMruFileName(1))
 
-        ' Save goes back to the opened file (W7), encoded; Save is then off until the next change.
+        ' Save goes back to the opened file, encoded; Save is then off until the next change.
         IRAs.Item(1).StartingValue = 23456789.01D
         Mdi.SaveFileData(DataFilePath & CurrentFileName)  ' as File > Save does
         Assert.Equal(New String() {f}, Directory.GetFiles(Dir))
@@ -160,7 +160,7 @@ Public Class FilesTests
         Assert.False(Mdi.DataIsChanged)
         Dim saved = PlanText()
 
-        ' Reopened: no "later version" warning, no fix-up, the same plan; amounts keep every digit (model 5.3).
+        ' Reopened: no "later version" warning, no fix-up, the same plan; amounts keep every digit.
         Mdi.OpenAndReadFile(f)
         Assert.Empty(Messages)
         Assert.Equal(saved, PlanText())
@@ -193,7 +193,7 @@ Public Class FilesTests
             i += 1
             Mdi.SaveFileData(Path.Combine(Dir, "listed" & i & ".frc"))
         End While
-        ' A plan already in the list may be saved over (S3: the chosen name is checked) ...
+        ' A plan already in the list may be saved over (the chosen name is checked) ...
         Dim listed = Path.Combine(Dir, "listed1.frc")
         DialogNames.Enqueue(listed)
         Messages.Clear()
@@ -222,7 +222,7 @@ Public Class FilesTests
         Assert.Equal("kept", CurrentFileNameSansExtension)
         Mdi.OpenAndReadFile((old))  ' by value: the name passed in is changed to Old.frc
         Assert.Contains(Messages, Function(m) m.Contains("created in the previous version 2"))
-        ' Read from the .For file itself (S2), deposits included (model 5.2).
+        ' Read from the .For file itself, deposits included.
         Assert.Equal("Pat", Persons.Item(1).Title)
         Assert.Equal(New Date(1960, 3, 15), Persons.Item(1).BirthDate)
         Dim savings = Accounts.Item(1)
@@ -296,7 +296,7 @@ Public Class FilesTests
         File.WriteAllText(old, TestPlans.PlanXml("<accounts><account><title>Brokerage</title><owner>Pat</owner><startingvalue>1000</startingvalue>" &
             "<specificlongtermtaxrateforthisaccount>0.15</specificlongtermtaxrateforthisaccount></account></accounts>").Replace("<assignedsourcerankconversiondone>True</assignedsourcerankconversiondone>", ""))
         Mdi.OpenAndReadFile(old)
-        ' The rate moves into the first-year change as its capital-gains rate (model 5.4).
+        ' The rate moves into the first-year change as its capital-gains rate.
         Assert.Contains(Messages, Function(m) m.Contains("The changed asset is: Brokerage"))
         Assert.Equal(0.15D, Accounts.Item(1).ParmChanges.Item(1).ParmChangeCapitalGainsTax)
         Assert.StartsWith("PD94", File.ReadAllText(old))
