@@ -68,51 +68,51 @@ Partial Friend Class FormDataEntry
                 DataEntryFieldDefArray(J).FieldHasFocus = True
                 DataEntryFieldDefArray(J).FieldLabel = "Annuity's Title:"
                 DataEntryFieldDefArray(J).FieldInitialValue = myObject.Title
-                DataEntryFieldDefArray(J).FieldType = 1
-                DataEntryFieldDefArray(J).FieldEditTest = 151
+                DataEntryFieldDefArray(J).FieldType = FIELDTYPETEXT
+                DataEntryFieldDefArray(J).FieldEditTest = FIELDTITLE + FIELDREQUIRED
                 J += 1
 
                 DataEntryFieldDefArray(J).FieldLabel = "Owner:"
                 DataEntryFieldDefArray(J).FieldInitialValue = myObject.InitialOwner
-                DataEntryFieldDefArray(J).FieldType = 2
-                DataEntryFieldDefArray(J).FieldFillListOption = 1 'exclude blank option
-                DataEntryFieldDefArray(J).FieldEditTest = 136  'this person can't be a joint owner
+                DataEntryFieldDefArray(J).FieldType = FIELDTYPECOMBO
+                DataEntryFieldDefArray(J).FieldFillListOption = FILLLISTPERSONS 'exclude blank option
+                DataEntryFieldDefArray(J).FieldEditTest = FIELDOWNER + FIELDREQUIRED  'this person can't be a joint owner
                 J += 1
 
                 DataEntryFieldDefArray(J).FieldLabel = "Joint Owner:"
                 DataEntryFieldDefArray(J).FieldInitialValue = myObject.InitialJointOwner
-                DataEntryFieldDefArray(J).FieldType = 2
-                DataEntryFieldDefArray(J).FieldFillListOption = 1 'exclude blank option
-                DataEntryFieldDefArray(J).FieldEditTest = 8  'this person must exist if not blank
+                DataEntryFieldDefArray(J).FieldType = FIELDTYPECOMBO
+                DataEntryFieldDefArray(J).FieldFillListOption = FILLLISTPERSONS 'exclude blank option
+                DataEntryFieldDefArray(J).FieldEditTest = FIELDOWNER  'this person must exist if not blank
                 J += 1
 
                 ' This unlabelled entry takes index 3 in the array, which is why the save step in
                 ' PROCESSRESPONSE1 moves J forward by 2 here.
                 DataEntryFieldDefArray(J).FieldAsInteger = 1
-                DataEntryFieldDefArray(J).FieldType = 9
-                DataEntryFieldDefArray(J).FieldEditTest = 0
+                DataEntryFieldDefArray(J).FieldType = FIELDTYPESPACER
+                DataEntryFieldDefArray(J).FieldEditTest = FIELDNONE
                 J += 1
 
                 DataEntryFieldDefArray(J).FieldLabel = "This Is A Variable Annuity:"
                 ' When the annuity is not variable, FieldInitialValue is left unset, so the
                 ' checkbox starts unchecked.
                 If myObject.VariableAnnuity Then DataEntryFieldDefArray(J).FieldInitialValue = "1"
-                DataEntryFieldDefArray(J).FieldType = 3
-                DataEntryFieldDefArray(J).FieldEditTest = 10
+                DataEntryFieldDefArray(J).FieldType = FIELDTYPECHECK
+                DataEntryFieldDefArray(J).FieldEditTest = FIELDCHECK
                 J += 1
 
                 ' This unlabelled entry takes index 5, which the save step skips with its second J
                 ' += 2.
                 DataEntryFieldDefArray(J).FieldAsInteger = 1
-                DataEntryFieldDefArray(J).FieldType = 9
-                DataEntryFieldDefArray(J).FieldEditTest = 0
+                DataEntryFieldDefArray(J).FieldType = FIELDTYPESPACER
+                DataEntryFieldDefArray(J).FieldEditTest = FIELDNONE
                 J += 1
 
                 DataEntryFieldDefArray(J).FieldLabel = "Description:"
                 DataEntryFieldDefArray(J).FieldInitialValue = myObject.Description
-                DataEntryFieldDefArray(J).FieldType = 11
+                DataEntryFieldDefArray(J).FieldType = FIELDTYPEDESCRIPTION
                 ' Description is the last field, at index 6, so the trim keeps seven entries.
-                DataEntryFieldDefArray(J).FieldEditTest = 2
+                DataEntryFieldDefArray(J).FieldEditTest = FIELDTEXT
                 ReDim Preserve DataEntryFieldDefArray(J)
                 LayOutControls(Panel2, S, DataEntryFieldDefArray)
 
@@ -254,20 +254,20 @@ Partial Friend Class FormDataEntry
                 ' CStr turns the Boolean into "True" or "False" as the initial value for each of
                 ' the three policy fields.
                 DataEntryFieldDefArray(J).FieldInitialValue = CStr(myObject.SingleLifeAnnuityPolicy)
-                DataEntryFieldDefArray(J).FieldType = 4
-                DataEntryFieldDefArray(J).FieldEditTest = 9
+                DataEntryFieldDefArray(J).FieldType = FIELDTYPEOPTION
+                DataEntryFieldDefArray(J).FieldEditTest = FIELDOPTION
                 J += 1
 
                 DataEntryFieldDefArray(J).FieldLabel = "Term Certain Annuity Policy:"
                 DataEntryFieldDefArray(J).FieldInitialValue = CStr(myObject.TermCertainAnnuityPolicy)
-                DataEntryFieldDefArray(J).FieldType = 4
-                DataEntryFieldDefArray(J).FieldEditTest = 9
+                DataEntryFieldDefArray(J).FieldType = FIELDTYPEOPTION
+                DataEntryFieldDefArray(J).FieldEditTest = FIELDOPTION
                 J += 1
 
                 DataEntryFieldDefArray(J).FieldLabel = "Contingent Annuitant Policy:"
                 DataEntryFieldDefArray(J).FieldInitialValue = CStr(myObject.ContingentAnnuitantPolicy)
-                DataEntryFieldDefArray(J).FieldType = 4
-                DataEntryFieldDefArray(J).FieldEditTest = 9
+                DataEntryFieldDefArray(J).FieldType = FIELDTYPEOPTION
+                DataEntryFieldDefArray(J).FieldEditTest = FIELDOPTION
                 J += 1
 
                 DataEntryFieldDefArray(J).FieldLabel = "Purchase Cost Of Annuity:"
@@ -276,8 +276,8 @@ Partial Friend Class FormDataEntry
                 If myObject.StartingContributionValue > 0 Then
                     DataEntryFieldDefArray(J).FieldInitialValue = FormatDollars(myObject.StartingContributionValue, "###,###,###,##0")
                 End If
-                DataEntryFieldDefArray(J).FieldType = 8
-                DataEntryFieldDefArray(J).FieldEditTest = 133
+                DataEntryFieldDefArray(J).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(J).FieldEditTest = FIELDMONEY + FIELDREQUIRED
                 J += 1
 
                 DataEntryFieldDefArray(J).FieldLabel = "Annuity Commencement Year:"
@@ -285,8 +285,8 @@ Partial Friend Class FormDataEntry
                 If myObject.AnnuityCommencementYear > 0 Then
                     DataEntryFieldDefArray(J).FieldInitialValue = CStr(myObject.AnnuityCommencementYear)
                 End If
-                DataEntryFieldDefArray(J).FieldType = 8
-                DataEntryFieldDefArray(J).FieldEditTest = 131
+                DataEntryFieldDefArray(J).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(J).FieldEditTest = FIELDYEAR + FIELDREQUIRED
                 ReDim Preserve DataEntryFieldDefArray(J)
                 LayOutControls(Panel2, S, DataEntryFieldDefArray)
 
@@ -374,32 +374,32 @@ Partial Friend Class FormDataEntry
                         If myObject.StartingValue > 0 Then
                             DataEntryFieldDefArray(J).FieldInitialValue = FormatDollars(myObject.StartingValue, "###,###,###,##0")
                         End If
-                        DataEntryFieldDefArray(J).FieldType = 8
-                        DataEntryFieldDefArray(J).FieldEditTest = 5
+                        DataEntryFieldDefArray(J).FieldType = FIELDTYPENUMBER
+                        DataEntryFieldDefArray(J).FieldEditTest = FIELDMONEY
                         J += 1
 
                         DataEntryFieldDefArray(J).FieldLabel = "Starting Value Of Your Contributions:"
                         If myObject.StartingContributionValue > 0 Then
                             DataEntryFieldDefArray(J).FieldInitialValue = FormatDollars(myObject.StartingContributionValue, "###,###,###,##0")
                         End If
-                        DataEntryFieldDefArray(J).FieldType = 8
-                        DataEntryFieldDefArray(J).FieldEditTest = 5
+                        DataEntryFieldDefArray(J).FieldType = FIELDTYPENUMBER
+                        DataEntryFieldDefArray(J).FieldEditTest = FIELDMONEY
                         J += 1
 
                         DataEntryFieldDefArray(J).FieldLabel = "Annuity Commencement Year (If Any):"
                         If myObject.AnnuityCommencementYear > 0 Then
                             DataEntryFieldDefArray(J).FieldInitialValue = CStr(myObject.AnnuityCommencementYear)
                         End If
-                        DataEntryFieldDefArray(J).FieldType = 8
-                        DataEntryFieldDefArray(J).FieldEditTest = 3
+                        DataEntryFieldDefArray(J).FieldType = FIELDTYPENUMBER
+                        DataEntryFieldDefArray(J).FieldEditTest = FIELDYEAR
                         J += 1
 
                         DataEntryFieldDefArray(J).FieldLabel = "Assumed Annuitization Interest Rate:"
                         If myObject.AnnuitizationInterestRate > 0 Then
                             DataEntryFieldDefArray(J).FieldInitialValue = FormatPercent(myObject.AnnuitizationInterestRate)
                         End If
-                        DataEntryFieldDefArray(J).FieldType = 7
-                        DataEntryFieldDefArray(J).FieldEditTest = 4
+                        DataEntryFieldDefArray(J).FieldType = FIELDTYPEPERCENT
+                        DataEntryFieldDefArray(J).FieldEditTest = FIELDPERCENT
 
                     Case myObject.SingleLifeAnnuityPolicy
 
@@ -409,8 +409,8 @@ Partial Friend Class FormDataEntry
                         If myObject.SingleLifeAnnuityAmount > 0 Then
                             DataEntryFieldDefArray(J).FieldInitialValue = FormatDollars(myObject.SingleLifeAnnuityAmount, "###,###,###,##0")
                         End If
-                        DataEntryFieldDefArray(J).FieldType = 8
-                        DataEntryFieldDefArray(J).FieldEditTest = 133
+                        DataEntryFieldDefArray(J).FieldType = FIELDTYPENUMBER
+                        DataEntryFieldDefArray(J).FieldEditTest = FIELDMONEY + FIELDREQUIRED
 
                     Case myObject.TermCertainAnnuityPolicy
 
@@ -420,16 +420,16 @@ Partial Friend Class FormDataEntry
                         If myObject.TermCertainPeriod > 0 Then
                             DataEntryFieldDefArray(J).FieldInitialValue = Format(myObject.TermCertainPeriod)
                         End If
-                        DataEntryFieldDefArray(J).FieldType = 8
-                        DataEntryFieldDefArray(J).FieldEditTest = 139
+                        DataEntryFieldDefArray(J).FieldType = FIELDTYPENUMBER
+                        DataEntryFieldDefArray(J).FieldEditTest = FIELDPERIOD + FIELDREQUIRED
                         J += 1
 
                         DataEntryFieldDefArray(J).FieldLabel = "Term Certain Annuity Amount:"
                         If myObject.TermCertainAmount > 0 Then
                             DataEntryFieldDefArray(J).FieldInitialValue = FormatDollars(myObject.TermCertainAmount, "###,###,###,##0")
                         End If
-                        DataEntryFieldDefArray(J).FieldType = 8
-                        DataEntryFieldDefArray(J).FieldEditTest = 133
+                        DataEntryFieldDefArray(J).FieldType = FIELDTYPENUMBER
+                        DataEntryFieldDefArray(J).FieldEditTest = FIELDMONEY + FIELDREQUIRED
 
                     Case myObject.ContingentAnnuitantPolicy
 
@@ -439,8 +439,8 @@ Partial Friend Class FormDataEntry
                         If myObject.ContingentAnnuitantLifeAnnuityAmount > 0 Then
                             DataEntryFieldDefArray(J).FieldInitialValue = FormatDollars(myObject.ContingentAnnuitantLifeAnnuityAmount, "###,###,###,##0")
                         End If
-                        DataEntryFieldDefArray(J).FieldType = 8
-                        DataEntryFieldDefArray(J).FieldEditTest = 133
+                        DataEntryFieldDefArray(J).FieldType = FIELDTYPENUMBER
+                        DataEntryFieldDefArray(J).FieldEditTest = FIELDMONEY + FIELDREQUIRED
                         J += 1
 
                         DataEntryFieldDefArray(J).FieldLabel = "Contingent Beneficiary Percentage:"
@@ -451,8 +451,8 @@ Partial Friend Class FormDataEntry
                             ' positive percentage is stored.
                             DataEntryFieldDefArray(J).FieldInitialValue = ""
                         End If
-                        DataEntryFieldDefArray(J).FieldType = 7
-                        DataEntryFieldDefArray(J).FieldEditTest = 132
+                        DataEntryFieldDefArray(J).FieldType = FIELDTYPEPERCENT
+                        DataEntryFieldDefArray(J).FieldEditTest = FIELDPERCENT + FIELDREQUIRED
 
                 End Select
 
@@ -607,8 +607,8 @@ Partial Friend Class FormDataEntry
                     Else
                         DataEntryFieldDefArray(J).FieldInitialValue = FormatPercent(myObject.SpecificROIForThisAccount)
                     End If
-                    DataEntryFieldDefArray(J).FieldType = 7
-                    DataEntryFieldDefArray(J).FieldEditTest = 4
+                    DataEntryFieldDefArray(J).FieldType = FIELDTYPEPERCENT
+                    DataEntryFieldDefArray(J).FieldEditTest = FIELDPERCENT
                     J += 1
 
                     DataEntryFieldDefArray(J).FieldLabel = "Specific Earnings Standard Deviation:"
@@ -620,8 +620,8 @@ Partial Friend Class FormDataEntry
                     Else
                         DataEntryFieldDefArray(J).FieldInitialValue = FormatPercent(myObject.SpecificSDForThisAccountROI)
                     End If
-                    DataEntryFieldDefArray(J).FieldType = 7
-                    DataEntryFieldDefArray(J).FieldEditTest = 4
+                    DataEntryFieldDefArray(J).FieldType = FIELDTYPEPERCENT
+                    DataEntryFieldDefArray(J).FieldEditTest = FIELDPERCENT
                     J += 1
                 End If
 
@@ -632,8 +632,8 @@ Partial Friend Class FormDataEntry
                 Else
                     DataEntryFieldDefArray(J).FieldInitialValue = FormatPercent(myObject.SpecificFedTaxRateForThisAccount)
                 End If
-                DataEntryFieldDefArray(J).FieldType = 7
-                DataEntryFieldDefArray(J).FieldEditTest = 4
+                DataEntryFieldDefArray(J).FieldType = FIELDTYPEPERCENT
+                DataEntryFieldDefArray(J).FieldEditTest = FIELDPERCENT
                 J += 1
 
                 DataEntryFieldDefArray(J).FieldLabel = "Specific State Income Tax Rate:"
@@ -642,8 +642,8 @@ Partial Friend Class FormDataEntry
                 Else
                     DataEntryFieldDefArray(J).FieldInitialValue = FormatPercent(myObject.SpecificStateTaxRateForThisAccount)
                 End If
-                DataEntryFieldDefArray(J).FieldType = 7
-                DataEntryFieldDefArray(J).FieldEditTest = 4
+                DataEntryFieldDefArray(J).FieldType = FIELDTYPEPERCENT
+                DataEntryFieldDefArray(J).FieldEditTest = FIELDPERCENT
                 ReDim Preserve DataEntryFieldDefArray(J)
                 LayOutControls(Panel2, S, DataEntryFieldDefArray)
 

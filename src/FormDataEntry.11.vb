@@ -83,7 +83,7 @@ Partial Friend Class FormDataEntry
                 ' changing both places.
                 DataEntryFieldDefArray(ControlCursor).FieldAsInteger = 1
                 DataEntryFieldDefArray(ControlCursor).FieldType = FIELDTYPESPACER
-                DataEntryFieldDefArray(ControlCursor).FieldEditTest = 0
+                DataEntryFieldDefArray(ControlCursor).FieldEditTest = FIELDNONE
 
                 ControlCursor += 1
                 DataEntryFieldDefArray(ControlCursor).FieldLabel = "Straight Life Policy:"
@@ -108,7 +108,7 @@ Partial Friend Class FormDataEntry
                 ' at index 8.
                 DataEntryFieldDefArray(ControlCursor).FieldAsInteger = 1
                 DataEntryFieldDefArray(ControlCursor).FieldType = FIELDTYPESPACER
-                DataEntryFieldDefArray(ControlCursor).FieldEditTest = 0
+                DataEntryFieldDefArray(ControlCursor).FieldEditTest = FIELDNONE
 
                 ControlCursor += 1
                 DataEntryFieldDefArray(ControlCursor).FieldLabel = "Description:"

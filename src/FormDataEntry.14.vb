@@ -42,8 +42,8 @@ Partial Friend Class FormDataEntry
 				' Index 0 is a hidden integer field that has no label and no edit test. The save
 				' code skips it and reads the title from index 1, so the two must keep this order.
 				DataEntryFieldDefArray(FieldNumber).FieldAsInteger = 2
-				DataEntryFieldDefArray(FieldNumber).FieldType = 9
-				DataEntryFieldDefArray(FieldNumber).FieldEditTest = 0
+				DataEntryFieldDefArray(FieldNumber).FieldType = FIELDTYPESPACER
+				DataEntryFieldDefArray(FieldNumber).FieldEditTest = FIELDNONE
 				
 				' Configure the text box for plan description.
 				FieldNumber = FieldNumber + 1
@@ -52,8 +52,8 @@ Partial Friend Class FormDataEntry
 				' The title is loaded from item 1 of ParametersCollection and written back to the
 				' same item when saved.
 				DataEntryFieldDefArray(FieldNumber).FieldInitialValue = ParametersCollection.Item(1).Title
-				DataEntryFieldDefArray(FieldNumber).FieldType = 12
-				DataEntryFieldDefArray(FieldNumber).FieldEditTest = 130
+				DataEntryFieldDefArray(FieldNumber).FieldType = FIELDTYPEPLANDESCRIPTION
+				DataEntryFieldDefArray(FieldNumber).FieldEditTest = FIELDTEXT + FIELDREQUIRED
 				
 				' Clean up to save the array
 				ReDim Preserve DataEntryFieldDefArray(FieldNumber)
@@ -216,8 +216,8 @@ Partial Friend Class FormDataEntry
 				If myObject.ParmChangeEffectiveYear > 0 Then
 					DataEntryFieldDefArray(FieldNumber).FieldInitialValue = CStr(myObject.ParmChangeEffectiveYear)
 				End If
-				DataEntryFieldDefArray(FieldNumber).FieldType = 8
-				DataEntryFieldDefArray(FieldNumber).FieldEditTest = 22
+				DataEntryFieldDefArray(FieldNumber).FieldType = FIELDTYPENUMBER
+				DataEntryFieldDefArray(FieldNumber).FieldEditTest = FIELDPARMCHANGESTARTYEAR
 
 				'***********************************************************************************************************************************
 				'***** Configure the optional text box for rate of return on earnings from principal for every account.
@@ -236,8 +236,8 @@ Partial Friend Class FormDataEntry
 					Else
 						DataEntryFieldDefArray(FieldNumber).FieldInitialValue = ""
 					End If
-					DataEntryFieldDefArray(FieldNumber).FieldType = 7
-					DataEntryFieldDefArray(FieldNumber).FieldEditTest = 4
+					DataEntryFieldDefArray(FieldNumber).FieldType = FIELDTYPEPERCENT
+					DataEntryFieldDefArray(FieldNumber).FieldEditTest = FIELDPERCENT
 				Else
 					' The effective date is used on financial items, but just setting to "off" here in case of coding error.
 					' the "not used" value for not involved financial items.
@@ -254,8 +254,8 @@ Partial Friend Class FormDataEntry
 				Else
 					DataEntryFieldDefArray(FieldNumber).FieldInitialValue = ""
 				End If
-				DataEntryFieldDefArray(FieldNumber).FieldType = 7
-				DataEntryFieldDefArray(FieldNumber).FieldEditTest = 4
+				DataEntryFieldDefArray(FieldNumber).FieldType = FIELDTYPEPERCENT
+				DataEntryFieldDefArray(FieldNumber).FieldEditTest = FIELDPERCENT
 				
 				'***********************************************************************************************************************************
 				'***** Configure the text box for effective State tax rate.
@@ -267,8 +267,8 @@ Partial Friend Class FormDataEntry
 				Else
 					DataEntryFieldDefArray(FieldNumber).FieldInitialValue = ""
 				End If
-				DataEntryFieldDefArray(FieldNumber).FieldType = 7
-				DataEntryFieldDefArray(FieldNumber).FieldEditTest = 4
+				DataEntryFieldDefArray(FieldNumber).FieldType = FIELDTYPEPERCENT
+				DataEntryFieldDefArray(FieldNumber).FieldEditTest = FIELDPERCENT
 								
 				'***********************************************************************************************************************************
 				'***** Configure the optional text box for annual investment gains tax.
@@ -281,8 +281,8 @@ Partial Friend Class FormDataEntry
 					Else
 						DataEntryFieldDefArray(FieldNumber).FieldInitialValue = ""
 					End If
-					DataEntryFieldDefArray(FieldNumber).FieldType = 7
-					DataEntryFieldDefArray(FieldNumber).FieldEditTest = 4
+					DataEntryFieldDefArray(FieldNumber).FieldType = FIELDTYPEPERCENT
+					DataEntryFieldDefArray(FieldNumber).FieldEditTest = FIELDPERCENT
 				Else
 					myObject.ParmChangeCapitalGainsTax = -1
 				End If
@@ -295,8 +295,8 @@ Partial Friend Class FormDataEntry
 				' steps over it with an extra increment, so removing it would shift every later
 				' index.
 				DataEntryFieldDefArray(FieldNumber).FieldAsInteger = 1
-				DataEntryFieldDefArray(FieldNumber).FieldType = 9
-				DataEntryFieldDefArray(FieldNumber).FieldEditTest = 0
+				DataEntryFieldDefArray(FieldNumber).FieldType = FIELDTYPESPACER
+				DataEntryFieldDefArray(FieldNumber).FieldEditTest = FIELDNONE
 				
 				'***********************************************************************************************************************************
 				'***** Set up the physical label and textbox on the form for the description input.
@@ -304,8 +304,8 @@ Partial Friend Class FormDataEntry
 				FieldNumber = FieldNumber + 1
 				DataEntryFieldDefArray(FieldNumber).FieldLabel = "Description:"
 				DataEntryFieldDefArray(FieldNumber).FieldInitialValue = myObject.Description
-				DataEntryFieldDefArray(FieldNumber).FieldType = 11
-				DataEntryFieldDefArray(FieldNumber).FieldEditTest = 2
+				DataEntryFieldDefArray(FieldNumber).FieldType = FIELDTYPEDESCRIPTION
+				DataEntryFieldDefArray(FieldNumber).FieldEditTest = FIELDTEXT
 
 				'***********************************************************************************************************************************
 				'***** Set up the checkbox to disable this instruction.
@@ -315,8 +315,8 @@ Partial Friend Class FormDataEntry
 				' CStr of a Boolean gives "True" or "False", which becomes the checkbox's initial
 				' state.
 				DataEntryFieldDefArray(FieldNumber).FieldInitialValue = CStr(myObject.IgnoreNow)
-				DataEntryFieldDefArray(FieldNumber).FieldType = 3
-				DataEntryFieldDefArray(FieldNumber).FieldEditTest = 10
+				DataEntryFieldDefArray(FieldNumber).FieldType = FIELDTYPECHECK
+				DataEntryFieldDefArray(FieldNumber).FieldEditTest = FIELDCHECK
 				' After all the fields are defined, We know the sizes of the labels and input fields on Panel2.
 				ReDim Preserve DataEntryFieldDefArray(FieldNumber)
 				
@@ -473,16 +473,16 @@ Partial Friend Class FormDataEntry
 				Else
 					DataEntryFieldDefArray(FieldNumber).FieldInitialValue = ""
 				End If
-				DataEntryFieldDefArray(FieldNumber).FieldType = 7
-				DataEntryFieldDefArray(FieldNumber).FieldEditTest = 4
+				DataEntryFieldDefArray(FieldNumber).FieldType = FIELDTYPEPERCENT
+				DataEntryFieldDefArray(FieldNumber).FieldEditTest = FIELDPERCENT
 				
 				'***********************************************************************************************************************************
 				'***** Configure the hidden integer data field that forces a calculation during edit checks.
 				'***********************************************************************************************************************************
 				FieldNumber = FieldNumber + 1
 				DataEntryFieldDefArray(FieldNumber).FieldAsInteger = 1
-				DataEntryFieldDefArray(FieldNumber).FieldType = 9
-				DataEntryFieldDefArray(FieldNumber).FieldEditTest = 0
+				DataEntryFieldDefArray(FieldNumber).FieldType = FIELDTYPESPACER
+				DataEntryFieldDefArray(FieldNumber).FieldEditTest = FIELDNONE
 
 				'***********************************************************************************************************************************
 				'***** Configure the optional text box for living expense change.
@@ -504,8 +504,8 @@ Partial Friend Class FormDataEntry
 				Else
 					DataEntryFieldDefArray(FieldNumber).FieldInitialValue = ""
 				End If
-				DataEntryFieldDefArray(FieldNumber).FieldType = 8
-				DataEntryFieldDefArray(FieldNumber).FieldEditTest = 21
+				DataEntryFieldDefArray(FieldNumber).FieldType = FIELDTYPENUMBER
+				DataEntryFieldDefArray(FieldNumber).FieldEditTest = FIELDMONEYPLUSMINUS
 
 
 				'***********************************************************************************************************************************
@@ -528,16 +528,16 @@ Partial Friend Class FormDataEntry
 				Else
 					DataEntryFieldDefArray(FieldNumber).FieldInitialValue = ""
 				End If
-				DataEntryFieldDefArray(FieldNumber).FieldType = 7
-				DataEntryFieldDefArray(FieldNumber).FieldEditTest = 20
+				DataEntryFieldDefArray(FieldNumber).FieldType = FIELDTYPEPERCENT
+				DataEntryFieldDefArray(FieldNumber).FieldEditTest = FIELDPERCENTPLUSMINUS
 
 				'***********************************************************************************************************************************
 				'***** Configure the hidden integer data field that reminds the program to update the year tipping point.
 				'***********************************************************************************************************************************
 				FieldNumber = FieldNumber + 1
 				DataEntryFieldDefArray(FieldNumber).FieldAsInteger = 1
-				DataEntryFieldDefArray(FieldNumber).FieldType = 9
-				DataEntryFieldDefArray(FieldNumber).FieldEditTest = 0
+				DataEntryFieldDefArray(FieldNumber).FieldType = FIELDTYPESPACER
+				DataEntryFieldDefArray(FieldNumber).FieldEditTest = FIELDNONE
 
 				'***********************************************************************************************************************************
 				'***** Configure the optional text box for individual yearly gift tax exclusion.
@@ -550,8 +550,8 @@ Partial Friend Class FormDataEntry
 				Else
 					DataEntryFieldDefArray(FieldNumber).FieldInitialValue = ""
 				End If
-				DataEntryFieldDefArray(FieldNumber).FieldType = 8
-				DataEntryFieldDefArray(FieldNumber).FieldEditTest = 19
+				DataEntryFieldDefArray(FieldNumber).FieldType = FIELDTYPENUMBER
+				DataEntryFieldDefArray(FieldNumber).FieldEditTest = FIELDPARMCHANGEMONEY
 
 				'***********************************************************************************************************************************
 				'***** Configure the optional text box for inflation index rate of yearly gift exclusion.
@@ -566,8 +566,8 @@ Partial Friend Class FormDataEntry
 				Else
 					DataEntryFieldDefArray(FieldNumber).FieldInitialValue = ""
 				End If
-				DataEntryFieldDefArray(FieldNumber).FieldType = 7
-				DataEntryFieldDefArray(FieldNumber).FieldEditTest = 4
+				DataEntryFieldDefArray(FieldNumber).FieldType = FIELDTYPEPERCENT
+				DataEntryFieldDefArray(FieldNumber).FieldEditTest = FIELDPERCENT
 
 				'***********************************************************************************************************************************
 				'***** Configure the optional text box for unified estate and lifetime gift tax exemption.
@@ -582,8 +582,8 @@ Partial Friend Class FormDataEntry
 				Else
 					DataEntryFieldDefArray(FieldNumber).FieldInitialValue = ""
 				End If
-				DataEntryFieldDefArray(FieldNumber).FieldType = 8
-				DataEntryFieldDefArray(FieldNumber).FieldEditTest = 19
+				DataEntryFieldDefArray(FieldNumber).FieldType = FIELDTYPENUMBER
+				DataEntryFieldDefArray(FieldNumber).FieldEditTest = FIELDPARMCHANGEMONEY
 
 				'***********************************************************************************************************************************
 				'***** Configure the optional text box for inflation index rate of unified exemption.
@@ -596,16 +596,16 @@ Partial Friend Class FormDataEntry
 				Else
 					DataEntryFieldDefArray(FieldNumber).FieldInitialValue = ""
 				End If
-				DataEntryFieldDefArray(FieldNumber).FieldType = 7
-				DataEntryFieldDefArray(FieldNumber).FieldEditTest = 4
+				DataEntryFieldDefArray(FieldNumber).FieldType = FIELDTYPEPERCENT
+				DataEntryFieldDefArray(FieldNumber).FieldEditTest = FIELDPERCENT
 
 				'***********************************************************************************************************************************
 				'***** Configure the hidden integer data field that reminds the program to update the year tipping point.
 				'***********************************************************************************************************************************
 				FieldNumber = FieldNumber + 1
 				DataEntryFieldDefArray(FieldNumber).FieldAsInteger = 1
-				DataEntryFieldDefArray(FieldNumber).FieldType = 9
-				DataEntryFieldDefArray(FieldNumber).FieldEditTest = 0
+				DataEntryFieldDefArray(FieldNumber).FieldType = FIELDTYPESPACER
+				DataEntryFieldDefArray(FieldNumber).FieldEditTest = FIELDNONE
 
 				'***********************************************************************************************************************************
 				'***** Configure the optional text box for excess estate tax rate.
@@ -618,8 +618,8 @@ Partial Friend Class FormDataEntry
 				Else
 					DataEntryFieldDefArray(FieldNumber).FieldInitialValue = ""
 				End If
-				DataEntryFieldDefArray(FieldNumber).FieldType = 7
-				DataEntryFieldDefArray(FieldNumber).FieldEditTest = 4
+				DataEntryFieldDefArray(FieldNumber).FieldType = FIELDTYPEPERCENT
+				DataEntryFieldDefArray(FieldNumber).FieldEditTest = FIELDPERCENT
 
 				'***********************************************************************************************************************************
 				'***** Configure the optional text box for excess gift tax rate.
@@ -631,8 +631,8 @@ Partial Friend Class FormDataEntry
 				Else
 					DataEntryFieldDefArray(FieldNumber).FieldInitialValue = ""
 				End If
-				DataEntryFieldDefArray(FieldNumber).FieldType = 7
-				DataEntryFieldDefArray(FieldNumber).FieldEditTest = 4
+				DataEntryFieldDefArray(FieldNumber).FieldType = FIELDTYPEPERCENT
+				DataEntryFieldDefArray(FieldNumber).FieldEditTest = FIELDPERCENT
 				
 				' After all the fields are defined, We know the sizes of the labels and input fields on Panel2.
 				ReDim Preserve DataEntryFieldDefArray(FieldNumber)

@@ -51,34 +51,34 @@ Partial Friend Class FormDataEntry
                 If myObject.Parameters.PlanPayoutStartYear > 0 Then
                     DataEntryFieldDefArray(lFieldCount).FieldInitialValue = CStr(MyObject.Parameters.PlanPayoutStartYear)
                 End If
-                DataEntryFieldDefArray(lFieldCount).FieldType = 8
-                DataEntryFieldDefArray(lFieldCount).FieldEditTest = 131
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDYEAR + FIELDREQUIRED
                 ' This type 9 entry holds its value in FieldAsInteger and has no label or edit
                 ' test. It still takes index 1, which the save code steps over.
                 lFieldCount = lFieldCount + 1                    'then add key field
                 DataEntryFieldDefArray(lFieldCount).FieldAsInteger = 1
-                DataEntryFieldDefArray(lFieldCount).FieldType = 9
-                DataEntryFieldDefArray(lFieldCount).FieldEditTest = 0
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPESPACER
+                DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDNONE
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldLabel = "I Am Married:"
                 If myObject.IsMarried = True Then
                     DataEntryFieldDefArray(lFieldCount).FieldInitialValue = "True"
                 End If
-                DataEntryFieldDefArray(lFieldCount).FieldType = 3
-                DataEntryFieldDefArray(lFieldCount).FieldEditTest = 10
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPECHECK
+                DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDCHECK
                 lFieldCount = lFieldCount + 1                    'then add key field
                 DataEntryFieldDefArray(lFieldCount).FieldAsInteger = 1
-                DataEntryFieldDefArray(lFieldCount).FieldType = 9
-                DataEntryFieldDefArray(lFieldCount).FieldEditTest = 0
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPESPACER
+                DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDNONE
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldLabel = "Plan's Description:"
                 ' The description is read from item 1 of ParametersCollection and written back to
                 ' the same item on save, not to myObject.Parameters.
                 DataEntryFieldDefArray(lFieldCount).FieldInitialValue = ObjectRoutines.ParametersCollection.ITem(1).Title
-                DataEntryFieldDefArray(lFieldCount).FieldType = 11
-                DataEntryFieldDefArray(lFieldCount).FieldEditTest = 2
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPEDESCRIPTION
+                DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDTEXT
                 ' ReDim Preserve trims the array to lFieldCount + 1 entries, so LayoutControls and
                 ' TestDataEntered see only entries that were filled in. For page 1 that is 5
                 ' entries, indexes 0 to 4.
@@ -174,8 +174,8 @@ Partial Friend Class FormDataEntry
                 DataEntryFieldDefArray(lFieldCount).FieldHasFocus = True
                 DataEntryFieldDefArray(lFieldCount).FieldLabel = "Your Name:"
                 DataEntryFieldDefArray(lFieldCount).FieldInitialValue = myObject.Person1.Title
-                DataEntryFieldDefArray(lFieldCount).FieldType = 1
-                DataEntryFieldDefArray(lFieldCount).FieldEditTest = 151
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPETEXT
+                DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDTITLE + FIELDREQUIRED
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldLabel = "Your Birth Date:"
@@ -184,8 +184,8 @@ Partial Friend Class FormDataEntry
                 If myObject.Person1.BirthDate > #1/1/1900# Then
                     DataEntryFieldDefArray(lFieldCount).FieldInitialValue = Format$(myObject.Person1.BirthDate, "MMM d yyyy")
                 End If
-                DataEntryFieldDefArray(lFieldCount).FieldType = 5
-                DataEntryFieldDefArray(lFieldCount).FieldEditTest = 129
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPEDATE
+                DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDDATE + FIELDREQUIRED
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldLabel = "Your Age At End Of Life Expectancy:"
@@ -196,38 +196,38 @@ Partial Friend Class FormDataEntry
                     ' here because of the >= 0 test.
                     DataEntryFieldDefArray(lFieldCount).FieldInitialValue = Format$(myObject.Person1.LifeExpectancy, "###;;85")
                 End If
-                DataEntryFieldDefArray(lFieldCount).FieldType = 8
-                DataEntryFieldDefArray(lFieldCount).FieldEditTest = 135
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDAGE + FIELDREQUIRED
 
                 ' When married, a type 9 entry at index 3 separates the two persons, so the spouse
                 ' fields are at indexes 4 to 6. When unmarried, the array ends at index 2.
                 If myObject.IsMarried = True Then
                     lFieldCount = lFieldCount + 1
                     DataEntryFieldDefArray(lFieldCount).FieldAsInteger = 2
-                    DataEntryFieldDefArray(lFieldCount).FieldType = 9
-                    DataEntryFieldDefArray(lFieldCount).FieldEditTest = 0
+                    DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPESPACER
+                    DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDNONE
 
                     lFieldCount = lFieldCount + 1
                     DataEntryFieldDefArray(lFieldCount).FieldLabel = "Spouse's Name:"
                     DataEntryFieldDefArray(lFieldCount).FieldInitialValue = myObject.Person2.Title
-                    DataEntryFieldDefArray(lFieldCount).FieldType = 1
-                    DataEntryFieldDefArray(lFieldCount).FieldEditTest = 151
+                    DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPETEXT
+                    DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDTITLE + FIELDREQUIRED
 
                     lFieldCount = lFieldCount + 1
                     DataEntryFieldDefArray(lFieldCount).FieldLabel = "Spouse's Birth Date:"
                     If myObject.Person2.BirthDate > #1/1/1900# Then
                         DataEntryFieldDefArray(lFieldCount).FieldInitialValue = Format$(myObject.Person2.BirthDate, "MMM d yyyy")
                     End If
-                    DataEntryFieldDefArray(lFieldCount).FieldType = 5
-                    DataEntryFieldDefArray(lFieldCount).FieldEditTest = 129
+                    DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPEDATE
+                    DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDDATE + FIELDREQUIRED
 
                     lFieldCount = lFieldCount + 1
                     DataEntryFieldDefArray(lFieldCount).FieldLabel = "Spouse's Age At End Of Life Expectancy:"
                     If myObject.Person2.LifeExpectancy >= 0 Then
                         DataEntryFieldDefArray(lFieldCount).FieldInitialValue = Format$(myObject.Person2.LifeExpectancy, "###;;85")
                     End If
-                    DataEntryFieldDefArray(lFieldCount).FieldType = 8
-                    DataEntryFieldDefArray(lFieldCount).FieldEditTest = 135
+                    DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPENUMBER
+                    DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDAGE + FIELDREQUIRED
                 End If
 
                 ReDim Preserve DataEntryFieldDefArray(lFieldCount)    'just leave what has been filled in
@@ -329,14 +329,14 @@ Partial Friend Class FormDataEntry
                 ' Page 3 starts with a type 9 entry at index 0, before any text, so the first
                 ' input field is at index 2 and takes the focus.
                 DataEntryFieldDefArray(lFieldCount).FieldAsInteger = 2
-                DataEntryFieldDefArray(lFieldCount).FieldType = 9
-                DataEntryFieldDefArray(lFieldCount).FieldEditTest = 0
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPESPACER
+                DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDNONE
 
                 lFieldCount = lFieldCount + 1
                 ' A type 10 entry carries its text in FieldInitialValue with no label or edit
                 ' test, but it still takes an index that the save code steps over.
                 DataEntryFieldDefArray(lFieldCount).FieldInitialValue = "Enter below the net, after-tax, cash-in-hand, amount you need for your retirement life style expenses. " & "This amount will be adjusted upwards yearly to compensate for the inflation rate you assume."
-                DataEntryFieldDefArray(lFieldCount).FieldType = 10
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPESECTIONHEAD
 
                 lFieldCount = lFieldCount + 1
                 ' The focus goes to the first input entry, which is index 2 on this page, not
@@ -346,17 +346,17 @@ Partial Friend Class FormDataEntry
                 If myObject.Parameters.PlanYearlyBuyingPower >= 0 Then
                     DataEntryFieldDefArray(lFieldCount).FieldInitialValue = ModuleDataSubRoutines.FormatDollars(myObject.Parameters.PlanYearlyBuyingPower,"###,###,###,##0")
                 End If
-                DataEntryFieldDefArray(lFieldCount).FieldType = 8
-                DataEntryFieldDefArray(lFieldCount).FieldEditTest = 133
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDMONEY + FIELDREQUIRED
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldAsInteger = 2
-                DataEntryFieldDefArray(lFieldCount).FieldType = 9
-                DataEntryFieldDefArray(lFieldCount).FieldEditTest = 0
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPESPACER
+                DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDNONE
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldInitialValue = "Enter below the net, after-tax, amount needed for any fixed expenses."
-                DataEntryFieldDefArray(lFieldCount).FieldType = 10
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPESECTIONHEAD
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldLabel = "Yearly dollars needed for fixed expenses:"
@@ -365,16 +365,16 @@ Partial Friend Class FormDataEntry
                 If myObject.CostInstruction.PayinAmount > 0 Then
                     DataEntryFieldDefArray(lFieldCount).FieldInitialValue = ModuleDataSubRoutines.FormatDollars(myObject.CostInstruction.PayinAmount,"###,###,###,##0")
                 End If
-                DataEntryFieldDefArray(lFieldCount).FieldType = 8
-                DataEntryFieldDefArray(lFieldCount).FieldEditTest = 5
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDMONEY
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldLabel = "Number of years fixed expenses are needed:"
                 If myObject.CostInstruction.PayinPeriodYears > 0 Then
                     DataEntryFieldDefArray(lFieldCount).FieldInitialValue = CStr(MyObject.CostInstruction.PayinPeriodYears)
                 End If
-                DataEntryFieldDefArray(lFieldCount).FieldType = 8
-                DataEntryFieldDefArray(lFieldCount).FieldEditTest = 7
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDAGE
 
                 ReDim Preserve DataEntryFieldDefArray(lFieldCount)    'just leave what has been filled in
                 ModuleDataEntryRoutines.LayoutControls(Panel2,lColumnTopSpacing,DataEntryFieldDefArray)
@@ -452,7 +452,7 @@ Partial Friend Class FormDataEntry
                 lFieldCount = 0
 
                 DataEntryFieldDefArray(lFieldCount).FieldInitialValue = "Enter below the annual rate of return that is used to calculate the before-tax earnings in each of your different investment accounts."
-                DataEntryFieldDefArray(lFieldCount).FieldType = 10
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPESECTIONHEAD
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldHasFocus = True
@@ -464,17 +464,17 @@ Partial Friend Class FormDataEntry
                 Else
                     DataEntryFieldDefArray(lFieldCount).FieldInitialValue = ""
                 End If
-                DataEntryFieldDefArray(lFieldCount).FieldType = 7
-                DataEntryFieldDefArray(lFieldCount).FieldEditTest = 132
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPEPERCENT
+                DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDPERCENT + FIELDREQUIRED
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldAsInteger = 1
-                DataEntryFieldDefArray(lFieldCount).FieldType = 9
-                DataEntryFieldDefArray(lFieldCount).FieldEditTest = 0
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPESPACER
+                DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDNONE
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldInitialValue = "Enter below the inflation rate used to adjust the amount of your yearly retirement life style expenses."
-                DataEntryFieldDefArray(lFieldCount).FieldType = 10
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPESECTIONHEAD
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldLabel = "Estimated yearly rate of inflation:"
@@ -483,17 +483,17 @@ Partial Friend Class FormDataEntry
                 Else
                     DataEntryFieldDefArray(lFieldCount).FieldInitialValue = ""
                 End If
-                DataEntryFieldDefArray(lFieldCount).FieldType = 7
-                DataEntryFieldDefArray(lFieldCount).FieldEditTest = 132
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPEPERCENT
+                DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDPERCENT + FIELDREQUIRED
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldAsInteger = 1
-                DataEntryFieldDefArray(lFieldCount).FieldType = 9
-                DataEntryFieldDefArray(lFieldCount).FieldEditTest = 0
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPESPACER
+                DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDNONE
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldInitialValue = "Enter below your effective tax rate, not your marginal rate, after retirement."
-                DataEntryFieldDefArray(lFieldCount).FieldType = 10
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPESECTIONHEAD
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldLabel = "Effective tax rate after retirement:"
@@ -502,8 +502,8 @@ Partial Friend Class FormDataEntry
                 Else
                     DataEntryFieldDefArray(lFieldCount).FieldInitialValue = ""
                 End If
-                DataEntryFieldDefArray(lFieldCount).FieldType = 7
-                DataEntryFieldDefArray(lFieldCount).FieldEditTest = 132
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPEPERCENT
+                DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDPERCENT + FIELDREQUIRED
 
                 ReDim Preserve DataEntryFieldDefArray(lFieldCount)    'just leave what has been filled in
                 ModuleDataEntryRoutines.LayoutControls(Panel2,lColumnTopSpacing,DataEntryFieldDefArray)
@@ -576,7 +576,7 @@ Partial Friend Class FormDataEntry
                 lFieldCount = 0
 
                 DataEntryFieldDefArray(lFieldCount).FieldInitialValue = "All of your accounts and all of your spouse's accounts are combined in to one joint " & "account for the purposes of this forecast. These are not your IRA or 401(k) accounts. " & "This is the sum of all your tax-normal investment accounts, brokerage accounts, and money market accounts."
-                DataEntryFieldDefArray(lFieldCount).FieldType = 10
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPESECTIONHEAD
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldHasFocus = True
@@ -588,17 +588,17 @@ Partial Friend Class FormDataEntry
                 Else
                     DataEntryFieldDefArray(lFieldCount).FieldInitialValue = ""
                 End If
-                DataEntryFieldDefArray(lFieldCount).FieldType = 8
-                DataEntryFieldDefArray(lFieldCount).FieldEditTest = 5
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDMONEY
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldAsInteger = 1
-                DataEntryFieldDefArray(lFieldCount).FieldType = 9
-                DataEntryFieldDefArray(lFieldCount).FieldEditTest = 0
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPESPACER
+                DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDNONE
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldInitialValue = "Enter here the savings you are adding to your tax-normal accounts until retirement. " & "These are not your IRA or 401(k) savings. " & "Enter the amount you are saving each year until retirement payout starts."
-                DataEntryFieldDefArray(lFieldCount).FieldType = 10
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPESECTIONHEAD
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldLabel = "Yearly savings to these accounts:"
@@ -607,17 +607,17 @@ Partial Friend Class FormDataEntry
                 Else
                     DataEntryFieldDefArray(lFieldCount).FieldInitialValue = ""
                 End If
-                DataEntryFieldDefArray(lFieldCount).FieldType = 8
-                DataEntryFieldDefArray(lFieldCount).FieldEditTest = 5
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDMONEY
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldAsInteger = 1
-                DataEntryFieldDefArray(lFieldCount).FieldType = 9
-                DataEntryFieldDefArray(lFieldCount).FieldEditTest = 0
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPESPACER
+                DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDNONE
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldInitialValue = "If you sell your house, you may have money available to add to your investment " & "accounts. Or you may have knowledge of some other windfall amount becoming available. " & "Enter the net after-tax income amount."
-                DataEntryFieldDefArray(lFieldCount).FieldType = 10
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPESECTIONHEAD
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldLabel = "Lump sum windfall:"
@@ -626,8 +626,8 @@ Partial Friend Class FormDataEntry
                 Else
                     DataEntryFieldDefArray(lFieldCount).FieldInitialValue = ""
                 End If
-                DataEntryFieldDefArray(lFieldCount).FieldType = 8
-                DataEntryFieldDefArray(lFieldCount).FieldEditTest = 5
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDMONEY
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldLabel = "Year windfall obtained:"
@@ -635,8 +635,8 @@ Partial Friend Class FormDataEntry
                 If myObject.Deposit2Instruction.DepositStartYear > 0 Then
                     DataEntryFieldDefArray(lFieldCount).FieldInitialValue = CStr(MyObject.Deposit2Instruction.DepositStartYear)
                 End If
-                DataEntryFieldDefArray(lFieldCount).FieldType = 8
-                DataEntryFieldDefArray(lFieldCount).FieldEditTest = 3
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDYEAR
 
                 ReDim Preserve DataEntryFieldDefArray(lFieldCount)    'just leave what has been filled in
                 ModuleDataEntryRoutines.LayoutControls(Panel2,lColumnTopSpacing,DataEntryFieldDefArray)
@@ -715,7 +715,7 @@ Partial Friend Class FormDataEntry
                 lFieldCount = 0
 
                 DataEntryFieldDefArray(lFieldCount).FieldInitialValue = "Current value of all traditional IRA accounts:"
-                DataEntryFieldDefArray(lFieldCount).FieldType = 10
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPESECTIONHEAD
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldHasFocus = True
@@ -723,8 +723,8 @@ Partial Friend Class FormDataEntry
                 If myObject.NormalIra1Account.StartingValue >= 0 Then
                     DataEntryFieldDefArray(lFieldCount).FieldInitialValue = ModuleDataSubRoutines.FormatDollars(myObject.NormalIra1Account.StartingValue,"###,###,###,##0")
                 End If
-                DataEntryFieldDefArray(lFieldCount).FieldType = 8
-                DataEntryFieldDefArray(lFieldCount).FieldEditTest = 5
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDMONEY
                 ' A spouse entry is inserted right after each "You:" entry only when married. This
                 ' pushes the following type 9, text and input entries one index further on.
                 If myObject.IsMarried = True Then
@@ -733,86 +733,86 @@ Partial Friend Class FormDataEntry
                     If myObject.NormalIra2Account.StartingValue >= 0 Then
                         DataEntryFieldDefArray(lFieldCount).FieldInitialValue = ModuleDataSubRoutines.FormatDollars(myObject.NormalIra2Account.StartingValue,"###,###,###,##0")
                     End If
-                    DataEntryFieldDefArray(lFieldCount).FieldType = 8
-                    DataEntryFieldDefArray(lFieldCount).FieldEditTest = 5
+                    DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPENUMBER
+                    DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDMONEY
                 End If
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldAsInteger = 0
-                DataEntryFieldDefArray(lFieldCount).FieldType = 9
-                DataEntryFieldDefArray(lFieldCount).FieldEditTest = 0
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPESPACER
+                DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDNONE
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldInitialValue = "Yearly amount of traditional IRA contributions until retirement:"
-                DataEntryFieldDefArray(lFieldCount).FieldType = 10
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPESECTIONHEAD
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldLabel = "You:"
                 If myObject.DepositNormalIra1Instruction.DepositAmount >= 0 Then
                     DataEntryFieldDefArray(lFieldCount).FieldInitialValue = ModuleDataSubRoutines.FormatDollars(myObject.DepositNormalIra1Instruction.DepositAmount,"###,###,###,##0")
                 End If
-                DataEntryFieldDefArray(lFieldCount).FieldType = 8
-                DataEntryFieldDefArray(lFieldCount).FieldEditTest = 5
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDMONEY
                 If myObject.IsMarried = True Then
                     lFieldCount = lFieldCount + 1
                     DataEntryFieldDefArray(lFieldCount).FieldLabel = "Spouse:"
                     If myObject.DepositNormalIra2Instruction.DepositAmount >= 0 Then
                         DataEntryFieldDefArray(lFieldCount).FieldInitialValue = ModuleDataSubRoutines.FormatDollars(myObject.DepositNormalIra2Instruction.DepositAmount,"###,###,###,##0")
                     End If
-                    DataEntryFieldDefArray(lFieldCount).FieldType = 8
-                    DataEntryFieldDefArray(lFieldCount).FieldEditTest = 5
+                    DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPENUMBER
+                    DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDMONEY
                 End If
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldAsInteger = 0
-                DataEntryFieldDefArray(lFieldCount).FieldType = 9
-                DataEntryFieldDefArray(lFieldCount).FieldEditTest = 0
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPESPACER
+                DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDNONE
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldInitialValue = "Current value of all Roth IRA accounts:"
-                DataEntryFieldDefArray(lFieldCount).FieldType = 10
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPESECTIONHEAD
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldLabel = "You:"
                 If myObject.RothIra1Account.StartingValue >= 0 Then
                     DataEntryFieldDefArray(lFieldCount).FieldInitialValue = ModuleDataSubRoutines.FormatDollars(myObject.RothIra1Account.StartingValue,"###,###,###,##0")
                 End If
-                DataEntryFieldDefArray(lFieldCount).FieldType = 8
-                DataEntryFieldDefArray(lFieldCount).FieldEditTest = 5
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDMONEY
                 If myObject.IsMarried = True Then
                     lFieldCount = lFieldCount + 1
                     DataEntryFieldDefArray(lFieldCount).FieldLabel = "Spouse:"
                     If myObject.RothIra2Account.StartingValue >= 0 Then
                         DataEntryFieldDefArray(lFieldCount).FieldInitialValue = ModuleDataSubRoutines.FormatDollars(myObject.RothIra2Account.StartingValue,"###,###,###,##0")
                     End If
-                    DataEntryFieldDefArray(lFieldCount).FieldType = 8
-                    DataEntryFieldDefArray(lFieldCount).FieldEditTest = 5
+                    DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPENUMBER
+                    DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDMONEY
                 End If
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldAsInteger = 0
-                DataEntryFieldDefArray(lFieldCount).FieldType = 9
-                DataEntryFieldDefArray(lFieldCount).FieldEditTest = 0
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPESPACER
+                DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDNONE
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldInitialValue = "Yearly amount of Roth IRA contributions until retirement:"
-                DataEntryFieldDefArray(lFieldCount).FieldType = 10
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPESECTIONHEAD
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldLabel = "You:"
                 If myObject.DepositRothIra1Instruction.DepositAmount >= 0 Then
                     DataEntryFieldDefArray(lFieldCount).FieldInitialValue = ModuleDataSubRoutines.FormatDollars(myObject.DepositRothIra1Instruction.DepositAmount,"###,###,###,##0")
                 End If
-                DataEntryFieldDefArray(lFieldCount).FieldType = 8
-                DataEntryFieldDefArray(lFieldCount).FieldEditTest = 5
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDMONEY
                 If myObject.IsMarried = True Then
                     lFieldCount = lFieldCount + 1
                     DataEntryFieldDefArray(lFieldCount).FieldLabel = "Spouse:"
                     If myObject.DepositRothIra2Instruction.DepositAmount >= 0 Then
                         DataEntryFieldDefArray(lFieldCount).FieldInitialValue = ModuleDataSubRoutines.FormatDollars(myObject.DepositRothIra2Instruction.DepositAmount,"###,###,###,##0")
                     End If
-                    DataEntryFieldDefArray(lFieldCount).FieldType = 8
-                    DataEntryFieldDefArray(lFieldCount).FieldEditTest = 5
+                    DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPENUMBER
+                    DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDMONEY
                 End If
 
                 ReDim Preserve DataEntryFieldDefArray(lFieldCount)    'just leave what has been filled in
@@ -910,7 +910,7 @@ Partial Friend Class FormDataEntry
                 lFieldCount = 0
 
                 DataEntryFieldDefArray(lFieldCount).FieldInitialValue = "Current value of all 401(k) accounts:"
-                DataEntryFieldDefArray(lFieldCount).FieldType = 10
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPESECTIONHEAD
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldHasFocus = True
@@ -918,42 +918,42 @@ Partial Friend Class FormDataEntry
                 If myObject.a401k1Account.StartingValue >= 0 Then
                     DataEntryFieldDefArray(lFieldCount).FieldInitialValue = ModuleDataSubRoutines.FormatDollars(myObject.a401k1Account.StartingValue,"###,###,###,##0")
                 End If
-                DataEntryFieldDefArray(lFieldCount).FieldType = 8
-                DataEntryFieldDefArray(lFieldCount).FieldEditTest = 5
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDMONEY
                 If myObject.IsMarried = True Then
                     lFieldCount = lFieldCount + 1
                     DataEntryFieldDefArray(lFieldCount).FieldLabel = "Spouse:"
                     If myObject.a401k2Account.StartingValue >= 0 Then
                         DataEntryFieldDefArray(lFieldCount).FieldInitialValue = ModuleDataSubRoutines.FormatDollars(myObject.a401k2Account.StartingValue,"###,###,###,##0")
                     End If
-                    DataEntryFieldDefArray(lFieldCount).FieldType = 8
-                    DataEntryFieldDefArray(lFieldCount).FieldEditTest = 5
+                    DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPENUMBER
+                    DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDMONEY
                 End If
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldAsInteger = 0
-                DataEntryFieldDefArray(lFieldCount).FieldType = 9
-                DataEntryFieldDefArray(lFieldCount).FieldEditTest = 0
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPESPACER
+                DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDNONE
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldInitialValue = "Yearly amount of 401(k) contributions until retirement:"
-                DataEntryFieldDefArray(lFieldCount).FieldType = 10
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPESECTIONHEAD
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldLabel = "You:"
                 If myObject.Deposit401k1Instruction.DepositAmount >= 0 Then
                     DataEntryFieldDefArray(lFieldCount).FieldInitialValue = ModuleDataSubRoutines.FormatDollars(myObject.Deposit401k1Instruction.DepositAmount,"###,###,###,##0")
                 End If
-                DataEntryFieldDefArray(lFieldCount).FieldType = 8
-                DataEntryFieldDefArray(lFieldCount).FieldEditTest = 5
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDMONEY
                 If myObject.IsMarried = True Then
                     lFieldCount = lFieldCount + 1
                     DataEntryFieldDefArray(lFieldCount).FieldLabel = "Spouse:"
                     If myObject.Deposit401k2Instruction.DepositAmount >= 0 Then
                         DataEntryFieldDefArray(lFieldCount).FieldInitialValue = ModuleDataSubRoutines.FormatDollars(myObject.Deposit401k2Instruction.DepositAmount,"###,###,###,##0")
                     End If
-                    DataEntryFieldDefArray(lFieldCount).FieldType = 8
-                    DataEntryFieldDefArray(lFieldCount).FieldEditTest = 5
+                    DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPENUMBER
+                    DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDMONEY
                 End If
 
                 ReDim Preserve DataEntryFieldDefArray(lFieldCount)    'just leave what has been filled in
@@ -1030,7 +1030,7 @@ Partial Friend Class FormDataEntry
                 lFieldCount = 0
 
                 DataEntryFieldDefArray(lFieldCount).FieldInitialValue = "Yearly social security benefit at age 65:"
-                DataEntryFieldDefArray(lFieldCount).FieldType = 10
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPESECTIONHEAD
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldHasFocus = True
@@ -1040,42 +1040,42 @@ Partial Friend Class FormDataEntry
                 If myObject.PensionSS1Account.ContingentAnnuitantLifeAnnuityAmount > 0 Then
                     DataEntryFieldDefArray(lFieldCount).FieldInitialValue = ModuleDataSubRoutines.FormatDollars(myObject.PensionSS1Account.ContingentAnnuitantLifeAnnuityAmount,"###,###,###,##0")
                 End If
-                DataEntryFieldDefArray(lFieldCount).FieldType = 8
-                DataEntryFieldDefArray(lFieldCount).FieldEditTest = 5
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDMONEY
                 If myObject.IsMarried = True Then
                     lFieldCount = lFieldCount + 1
                     DataEntryFieldDefArray(lFieldCount).FieldLabel = "Spouse:"
                     If myObject.PensionSS2Account.ContingentAnnuitantLifeAnnuityAmount > 0 Then
                         DataEntryFieldDefArray(lFieldCount).FieldInitialValue = ModuleDataSubRoutines.FormatDollars(myObject.PensionSS2Account.ContingentAnnuitantLifeAnnuityAmount,"###,###,###,##0")
                     End If
-                    DataEntryFieldDefArray(lFieldCount).FieldType = 8
-                    DataEntryFieldDefArray(lFieldCount).FieldEditTest = 5
+                    DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPENUMBER
+                    DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDMONEY
                 End If
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldAsInteger = 0
-                DataEntryFieldDefArray(lFieldCount).FieldType = 9
-                DataEntryFieldDefArray(lFieldCount).FieldEditTest = 0
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPESPACER
+                DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDNONE
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldInitialValue = "Yearly pension benefit at age 65:"
-                DataEntryFieldDefArray(lFieldCount).FieldType = 10
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPESECTIONHEAD
 
                 lFieldCount = lFieldCount + 1
                 DataEntryFieldDefArray(lFieldCount).FieldLabel = "You:"
                 If myObject.Pension1Account.SingleLifeAnnuityAmount > 0 Then
                     DataEntryFieldDefArray(lFieldCount).FieldInitialValue = ModuleDataSubRoutines.FormatDollars(myObject.Pension1Account.SingleLifeAnnuityAmount,"###,###,###,##0")
                 End If
-                DataEntryFieldDefArray(lFieldCount).FieldType = 8
-                DataEntryFieldDefArray(lFieldCount).FieldEditTest = 5
+                DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDMONEY
                 If myObject.IsMarried = True Then
                     lFieldCount = lFieldCount + 1
                     DataEntryFieldDefArray(lFieldCount).FieldLabel = "Spouse:"
                     If myObject.Pension2Account.SingleLifeAnnuityAmount > 0 Then
                         DataEntryFieldDefArray(lFieldCount).FieldInitialValue = ModuleDataSubRoutines.FormatDollars(myObject.Pension2Account.SingleLifeAnnuityAmount,"###,###,###,##0")
                     End If
-                    DataEntryFieldDefArray(lFieldCount).FieldType = 8
-                    DataEntryFieldDefArray(lFieldCount).FieldEditTest = 5
+                    DataEntryFieldDefArray(lFieldCount).FieldType = FIELDTYPENUMBER
+                    DataEntryFieldDefArray(lFieldCount).FieldEditTest = FIELDMONEY
                 End If
 
                 ReDim Preserve DataEntryFieldDefArray(lFieldCount)    'just leave what has been filled in

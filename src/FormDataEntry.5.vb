@@ -77,13 +77,13 @@ Partial Friend Class FormDataEntry
                 DataEntryFieldDefArray(FieldIndex).FieldLabel = "Amount Of Cost: "
                 If myObject.PayinAmount > 0 Then DataEntryFieldDefArray(FieldIndex).FieldInitialValue = FormatDollars(myObject.PayinAmount, "###,###,###,##0")
                 DataEntryFieldDefArray(FieldIndex).FieldType = FIELDTYPENUMBER
-                DataEntryFieldDefArray(FieldIndex).FieldEditTest = 133
+                DataEntryFieldDefArray(FieldIndex).FieldEditTest = FIELDMONEY + FIELDREQUIRED
 
                 FieldIndex += 1
                 DataEntryFieldDefArray(FieldIndex).FieldLabel = "Start Year Of Cost:"
                 If myObject.PayinStartYear > 0 Then DataEntryFieldDefArray(FieldIndex).FieldInitialValue = CStr(myObject.PayinStartYear)
                 DataEntryFieldDefArray(FieldIndex).FieldType = FIELDTYPENUMBER
-                DataEntryFieldDefArray(FieldIndex).FieldEditTest = 18
+                DataEntryFieldDefArray(FieldIndex).FieldEditTest = FIELDSTARTYEAR
 
                 FieldIndex += 1
                 DataEntryFieldDefArray(FieldIndex).FieldLabel = "Cost Duration Years:"
@@ -141,7 +141,7 @@ Partial Friend Class FormDataEntry
                 DataEntryFieldDefArray(FieldIndex).FieldType = FIELDTYPECOMBO
                 DataEntryFieldDefArray(FieldIndex).FieldFillListOption = FILLLISTINDEXINGCOST
                 DataEntryFieldDefArray(FieldIndex).FieldFillListException = myObject.ParentTitle 'this cost item (not used)
-                DataEntryFieldDefArray(FieldIndex).FieldEditTest = 25 'required list entry
+                DataEntryFieldDefArray(FieldIndex).FieldEditTest = FIELDINDEXINGSTARTYEAR 'required list entry
 
                 FieldIndex += 1
                 DataEntryFieldDefArray(FieldIndex).FieldAsInteger = 1   'min lines of Description
@@ -419,7 +419,7 @@ Partial Friend Class FormDataEntry
                 DataEntryFieldDefArray(FieldIndex).FieldLabel = "Withdrawal Start Year:"
                 If myObject.PayoutStartYear > 0 Then DataEntryFieldDefArray(FieldIndex).FieldInitialValue = CStr(myObject.PayoutStartYear)
                 DataEntryFieldDefArray(FieldIndex).FieldType = FIELDTYPENUMBER
-                DataEntryFieldDefArray(FieldIndex).FieldEditTest = 18
+                DataEntryFieldDefArray(FieldIndex).FieldEditTest = FIELDSTARTYEAR
 
                 FieldIndex += 1
                 DataEntryFieldDefArray(FieldIndex).FieldLabel = "Withdrawal Duration Years:"
@@ -475,7 +475,7 @@ Partial Friend Class FormDataEntry
                     DataEntryFieldDefArray(FieldIndex).FieldType = FIELDTYPECOMBO
                     DataEntryFieldDefArray(FieldIndex).FieldFillListOption = FILLLISTINDEXINGWITHDRAWAL
                     DataEntryFieldDefArray(FieldIndex).FieldFillListException = myObject.ParentTitle 'this withdraw item (not used)
-                    DataEntryFieldDefArray(FieldIndex).FieldEditTest = 25 'required list entry
+                    DataEntryFieldDefArray(FieldIndex).FieldEditTest = FIELDINDEXINGSTARTYEAR 'required list entry
                 End If
 
                 FieldIndex += 1

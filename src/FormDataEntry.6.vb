@@ -502,7 +502,7 @@ Partial Friend Class FormDataEntry
                 ' index. Moving it shifts the tax rate's index.
                 DataEntryFieldDefArray(i).FieldAsInteger = 1
                 DataEntryFieldDefArray(i).FieldType = FIELDTYPESPACER
-                DataEntryFieldDefArray(i).FieldEditTest = 0
+                DataEntryFieldDefArray(i).FieldEditTest = FIELDNONE
                 i += 1
                 DataEntryFieldDefArray(i).FieldHasFocus = False
                 DataEntryFieldDefArray(i).FieldLabel = "Use This Specific Tax Rate:"

@@ -73,40 +73,40 @@ Partial Friend Class FormDataEntry
                 DataEntryFieldDefArray(FieldCount).FieldHasFocus = True
                 DataEntryFieldDefArray(FieldCount).FieldLabel = "Person's Name:"
                 DataEntryFieldDefArray(FieldCount).FieldInitialValue = myObject.Title
-                DataEntryFieldDefArray(FieldCount).FieldType = 1
-                DataEntryFieldDefArray(FieldCount).FieldEditTest = 151
+                DataEntryFieldDefArray(FieldCount).FieldType = FIELDTYPETEXT
+                DataEntryFieldDefArray(FieldCount).FieldEditTest = FIELDTITLE + FIELDREQUIRED
                 FieldCount = FieldCount + 1
                 DataEntryFieldDefArray(FieldCount).FieldLabel = "Birth Date:"
                 ' A new person's birth date is left blank so that no default date appears as if it
                 ' had been entered.
                 If Not InitialEmptyForm Then DataEntryFieldDefArray(FieldCount).FieldInitialValue = Format(myObject.BirthDate, "MMM d yyyy")
-                DataEntryFieldDefArray(FieldCount).FieldType = 5
-                DataEntryFieldDefArray(FieldCount).FieldEditTest = 129
+                DataEntryFieldDefArray(FieldCount).FieldType = FIELDTYPEDATE
+                DataEntryFieldDefArray(FieldCount).FieldEditTest = FIELDDATE + FIELDREQUIRED
                 FieldCount = FieldCount + 1
                 DataEntryFieldDefArray(FieldCount).FieldLabel = "Age At End Of Life Expectancy:"
                 ' The zero section of "###;;85" shows 85 for an unset age of 0, and 90 shows as
                 ' "90"; negative values leave the field blank.
                 If myObject.LifeExpectancy >= 0 Then DataEntryFieldDefArray(FieldCount).FieldInitialValue = Format(myObject.LifeExpectancy, "###;;85")
-                DataEntryFieldDefArray(FieldCount).FieldType = 8
-                DataEntryFieldDefArray(FieldCount).FieldEditTest = 135
+                DataEntryFieldDefArray(FieldCount).FieldType = FIELDTYPENUMBER
+                DataEntryFieldDefArray(FieldCount).FieldEditTest = FIELDAGE + FIELDREQUIRED
                 ' These four fields exist only while fewer than two principals are counted, so
                 ' their presence shifts every later array index.
                 If myObject.PrincipalCount < 2 Then
                     FieldCount = FieldCount + 1
                     DataEntryFieldDefArray(FieldCount).FieldLabel = "This Person Is A Principal (Spouse):"
                     If myObject.IsASpouse Then DataEntryFieldDefArray(FieldCount).FieldInitialValue = "True"
-                    DataEntryFieldDefArray(FieldCount).FieldType = 3
-                    DataEntryFieldDefArray(FieldCount).FieldEditTest = 10
+                    DataEntryFieldDefArray(FieldCount).FieldType = FIELDTYPECHECK
+                    DataEntryFieldDefArray(FieldCount).FieldEditTest = FIELDCHECK
                     FieldCount = FieldCount + 1
                     DataEntryFieldDefArray(FieldCount).FieldLabel = "Is A Source Of Expense Funds:"
                     If myObject.IsASourceOfPayoutFunds Then DataEntryFieldDefArray(FieldCount).FieldInitialValue = "True"
-                    DataEntryFieldDefArray(FieldCount).FieldType = 3
-                    DataEntryFieldDefArray(FieldCount).FieldEditTest = 10
+                    DataEntryFieldDefArray(FieldCount).FieldType = FIELDTYPECHECK
+                    DataEntryFieldDefArray(FieldCount).FieldEditTest = FIELDCHECK
                     FieldCount = FieldCount + 1
                     DataEntryFieldDefArray(FieldCount).FieldLabel = "Is Totally And Permanently Disabled:"
                     If myObject.IsDisabled Then DataEntryFieldDefArray(FieldCount).FieldInitialValue = "True"
-                    DataEntryFieldDefArray(FieldCount).FieldType = 3
-                    DataEntryFieldDefArray(FieldCount).FieldEditTest = 10
+                    DataEntryFieldDefArray(FieldCount).FieldType = FIELDTYPECHECK
+                    DataEntryFieldDefArray(FieldCount).FieldEditTest = FIELDCHECK
                     FieldCount = FieldCount + 1
                     DataEntryFieldDefArray(FieldCount).FieldLabel = "At Death, Reduce Total Retirement Expenses By This Percentage:"
                     ' A negative rate means no rate is set, so the field starts empty; 0.25 shows
@@ -116,18 +116,18 @@ Partial Friend Class FormDataEntry
                     Else
                         DataEntryFieldDefArray(FieldCount).FieldInitialValue = ""
                     End If
-                    DataEntryFieldDefArray(FieldCount).FieldType = 7
-                    DataEntryFieldDefArray(FieldCount).FieldEditTest = 4
+                    DataEntryFieldDefArray(FieldCount).FieldType = FIELDTYPEPERCENT
+                    DataEntryFieldDefArray(FieldCount).FieldEditTest = FIELDPERCENT
                 End If
                 FieldCount = FieldCount + 1
                 DataEntryFieldDefArray(FieldCount).FieldAsInteger = 1
-                DataEntryFieldDefArray(FieldCount).FieldType = 9
-                DataEntryFieldDefArray(FieldCount).FieldEditTest = 0
+                DataEntryFieldDefArray(FieldCount).FieldType = FIELDTYPESPACER
+                DataEntryFieldDefArray(FieldCount).FieldEditTest = FIELDNONE
                 FieldCount = FieldCount + 1
                 DataEntryFieldDefArray(FieldCount).FieldLabel = "Description:"
                 DataEntryFieldDefArray(FieldCount).FieldInitialValue = myObject.Description
-                DataEntryFieldDefArray(FieldCount).FieldType = 11
-                DataEntryFieldDefArray(FieldCount).FieldEditTest = 2
+                DataEntryFieldDefArray(FieldCount).FieldType = FIELDTYPEDESCRIPTION
+                DataEntryFieldDefArray(FieldCount).FieldEditTest = FIELDTEXT
                 ' This trims the 51 preallocated slots to the fields actually defined, so the
                 ' layout sees no empty trailing entries.
                 ReDim Preserve DataEntryFieldDefArray(FieldCount)
