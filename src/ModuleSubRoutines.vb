@@ -72,8 +72,15 @@ Module ModuleSubRoutines
             ' return.
             ReleaseDC(hwnd, hDC)
         Catch ex As Exception
-            ' Without the Windows DLLs the screen's DPI comes from GDI+.
-            Using ScreenGraphics As Graphics = Graphics.FromHwnd(IntPtr.Zero)
+            ' Without the Windows DLLs the screen's DPI comes from GDI+. Mono's first opening of
+            ' the X display can be cut short by a signal to the process, so it is tried once more.
+            Dim ScreenGraphics As Graphics
+            Try
+                ScreenGraphics = Graphics.FromHwnd(IntPtr.Zero)
+            Catch NoDisplay As NotSupportedException
+                ScreenGraphics = Graphics.FromHwnd(IntPtr.Zero)
+            End Try
+            Using ScreenGraphics
                 dpi = CInt(ScreenGraphics.DpiX)
             End Using
         End Try
