@@ -594,7 +594,6 @@ Partial Public Class FormMDI
                 DisplayManager.SetupDecisionRulesWindow(MonteCarloResults)
                 FinalizeDecisionRulesSimulations()
             End If
-            SimulationActive = False
 
         Catch FEx As ForecasterException
             Dim msg As String = FEx.Message

@@ -69,7 +69,6 @@ Partial Public Class FormMDI
             If Success Then
                 DisplayManager.SetupMonteCarloResultsWindow(MonteCarloResults)    '5-4-07
             End If
-            SimulationActive = False
         Catch ex As ForecasterException
             ' For ForecasterException the inner message is shown first, then the outer one. It is
             ' not published to the error log.
