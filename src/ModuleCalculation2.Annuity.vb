@@ -412,9 +412,10 @@ Partial Module ModuleCalculation2
                                     End If
                                     ' The table lifetime is rounded up to whole years. It sets the
                                     ' payment factor. ExpectedLifetime, from the person's own life
-                                    ' expectancy, sets the exclusion ratio.
+                                    ' expectancy, sets the exclusion ratio. It is at least 2, so
+                                    ' at least one payment is expected below.
                                     AssumedLifetime = CInt(System.Math.Ceiling(BestGuessLifeExpectancy(AgeIndex)))
-                                    ExpectedLifetime = Person.LifeExpectancy - Ages
+                                    ExpectedLifetime = System.Math.Max(Person.LifeExpectancy - Ages, 2)
 
                                     If .VariableAnnuity Then
                                         InterestRate = .AnnuitizationInterestRate
@@ -446,8 +447,7 @@ Partial Module ModuleCalculation2
                                         ' The share of each payment that is a return of
                                         ' contributions. For example, with 60,000 contributed, a
                                         ' benefit of 8,025 and ExpectedLifetime of 20: 60,000 /
-                                        ' (19 * 8,025) = 0.39. ExpectedLifetime must be above 1,
-                                        ' or the Decimal divisor is zero and the division throws.
+                                        ' (19 * 8,025) = 0.39.
                                         .ExclusionRatio = .CumulativeContributionValue / SingleLifeAnnuity
                                         ' The balance is used up by annuitizing. From here on the
                                         ' year's end balance is built only from this year's flows,

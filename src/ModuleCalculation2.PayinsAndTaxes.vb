@@ -302,8 +302,9 @@ ExitPoint:
                         End If
                     End If
                     ' Fixed annuities and annuitized variable ones are taxed by the exclusion
-                    ' ratio. With a ratio of 0.4, a 10,000 payment has 6,000 taxable.
-                    AmountTaxable = Amount * (1 - .ExclusionRatio)
+                    ' ratio. With a ratio of 0.4, a 10,000 payment has 6,000 taxable. A ratio
+                    ' above 1 counts as 1, so no more than the payment is tax free.
+                    AmountTaxable = Amount * (1 - Math.Min(.ExclusionRatio, 1))
                     TaxAmount = Math.Round(AmountTaxable * OriginalTaxRate, 0)
                 Case "account"
                     If .TaxNormalLongTermRealizedGains Then

@@ -304,6 +304,19 @@ Public Class CalculationTests
     End Sub
 
     <Fact>
+    Public Sub AnAnnuityStartedInItsOwnersLastYearsIsCalculated()
+        ' Pat lives to 90 (2050). Annuitized in 2049 or 2050, one year of life or none is left: the
+        ' exclusion ratio once divided by zero, or came out negative.
+        For Each Start In {"2049", "2050"}
+            Assert.True(Calculate(TestPlans.PlanXml("<annuities><annuity><title>Annuity</title><initialowner>Pat</initialowner><startingvalue>100000</startingvalue><startingcontributionvalue>50000</startingcontributionvalue>" &
+                "<annuitycommencementyear>" & Start & "</annuitycommencementyear><singlelifeannuitypolicy>True</singlelifeannuitypolicy><singlelifeannuityamount>10000</singlelifeannuityamount></annuity></annuities>",
+                "<yourfederaltaxrate>0.2</yourfederaltaxrate><planyearlybuyingpower>100000</planyearlybuyingpower>")))
+            ' 50,000 paid in is more than the payments still expected, so the 10,000 is all tax free.
+            Assert.Contains(Start & vbTab & "0" & vbTab & "Tax payment due for annuity payment", Journal(Item(Annuities, "Annuity")))
+        Next
+    End Sub
+
+    <Fact>
     Public Sub ATermCertainPensionPaysItsTermIndexedOrNot()
         ' Ten payments from 2027 are 2027-2036; the unindexed one once paid an eleventh in 2037.
         For Each Index In {"", "<indexrate>0.02</indexrate>"}
