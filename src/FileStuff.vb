@@ -23,7 +23,9 @@ Module FileStuff
                 End If
             End If
         Else
-            ' With no separator the whole input is returned, extension included.
+            ' With no separator the whole input is the title.
+            pos = file_name.LastIndexOf(".")
+            If NoExtension AndAlso pos >= 0 Then Return file_name.Substring(0, pos)
             Return file_name
         End If
     End Function

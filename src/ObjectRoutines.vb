@@ -8,8 +8,8 @@ Module ObjectRoutines
 
     ''' <summary>
     ''' Returns True for Nothing or a string shorter than six characters. Otherwise the first three
-    ''' dot-separated parts must be integers. E.g. "3.1.7" against 3, 1, 8 returns True: 3 is not
-    ''' above 3, 1 is not above 1, and 7 is below 8.
+    ''' dot-separated parts must be integers, and the first part that differs decides. E.g. "3.1.7"
+    ''' against 3, 1, 8 returns True: 3 and 1 are equal, and 7 is below 8.
     ''' </summary>
     Public Function FileVersionBeforeSpecifiedVersion(ByVal VersionString As String, ByVal Major As Integer, ByVal Minor As Integer,
                                                       ByVal Build As Integer) As Boolean
@@ -19,7 +19,9 @@ Module ObjectRoutines
         If VersionString.Length < 6 Then Return True
         VerArray = Split(VersionString, ".")
         If CInt(VerArray(0)) > Major Then Return False
+        If CInt(VerArray(0)) < Major Then Return True
         If CInt(VerArray(1)) > Minor Then Return False
+        If CInt(VerArray(1)) < Minor Then Return True
         If CInt(VerArray(2)) >= Build Then Return False
 
         Return True

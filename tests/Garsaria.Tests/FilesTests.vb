@@ -167,6 +167,13 @@ Public Class FilesTests
         Assert.Equal(23456789.01D, IRAs.Item(1).StartingValue)
         Assert.Equal("007", IRAs.Item(1).Title)
         Assert.Equal(FullVersionCaption, Parameters.FileSavedWithThisForecasterVersion)
+
+        ' Opened by a bare name, as a command line gives it, the title on printed pages drops the extension too.
+        Dim Here = Environment.CurrentDirectory
+        Environment.CurrentDirectory = Dir
+        Mdi.OpenAndReadFile("plain.xml")
+        Environment.CurrentDirectory = Here
+        Assert.Equal("plain", CurrentFileNameSansExtension)
     End Sub
 
     <Fact>
@@ -320,6 +327,7 @@ Public Class FilesTests
             Assert.True(FileVersionBeforeSpecifiedVersion("3.0.62.0", 3, 0, 63))
             Assert.False(FileVersionBeforeSpecifiedVersion("3.0.63.0", 3, 0, 63))
             Assert.True(FileVersionBeforeSpecifiedVersion(Nothing, 3, 0, 63))
+            Assert.True(FileVersionBeforeSpecifiedVersion("2.9.100.0", 3, 0, 63))
         Finally
             FullVersionCaption = keep
         End Try
