@@ -359,9 +359,10 @@ Module ObjectRoutines
         myBrush = New SolidBrush(Color.Black)
         ' The pen is 3 units wide.
         myPen = New Pen(myBrush, 3)
+        ' The form is repainted first, so the repaint does not wipe out the line.
+        theForm.Refresh()
         g = theForm.CreateGraphics
         g.DrawLine(myPen, x1, y1, x2, y2)
-        theForm.Refresh()
         myPen.Dispose()
         g.Dispose()
 
@@ -684,10 +685,12 @@ Module ObjectRoutines
                 End If
             Loop While True
             ' The joint owner is resolved only after the primary owner was found. It starts from
-            ' the joint owner named by the last object in the primary chain.
+            ' the joint owner named by the last object in the primary chain, and that object is
+            ' recorded for a Third Party joint owner.
             If Len(JointOwnerTitle) > 0 AndAlso Not .OwnerNotFound Then
                 theOwnerTitle = JointOwnerTitle
                 theObjectTitle = lastObjectTitle
+                theOwnerObject = ReturnNamedObject(lastObjectTitle)
                 Do
                     If theOwnerTitle = "Third Party" And Not JointOwnersMustBePersons Then
                         .JointOwnerExists = True
