@@ -11,12 +11,13 @@ Module ModuleRegSettings
     ''' Restores a form's saved bounds and state. Each value falls back to the form's current one
     ''' when nothing is stored.
     ''' </summary>
-    Sub DimensionsFromRegistry(ByRef This As Form, Optional ByVal SizeOnly As Boolean = False, Optional ByVal LocationOnly As Boolean = False, Optional ByVal IgnoreState As Boolean = False, Optional ByVal HideWindow As Boolean = False)
+    Sub DimensionsFromRegistry(ByRef This As Form, Optional ByVal SizeOnly As Boolean = False, Optional ByVal LocationOnly As Boolean = False, Optional ByVal IgnoreState As Boolean = False, Optional ByVal HideWindow As Boolean = False, Optional ByVal Instance As String = "")
 
         ' The settings key uses the executable's file name with its extension, for example
-        ' App.exe, and the form's Name as the section.
+        ' App.exe (App.exe.Instance for a named instance), and the form's Name as the section.
         Dim anApp As String = FileStuff.FileTitle(System.Reflection.Assembly.GetExecutingAssembly.Location)
         Dim aForm As String = This.Name
+        If Instance <> "" Then anApp = anApp & "." & Instance
 
         With This
             If SizeOnly = False Then
