@@ -1051,7 +1051,7 @@ Friend Class DisplayManager
             y = TheDictionary.Count
             Series = y
             Lines = FormDisplay.CountLineCheckboxes()
-            .OpenData(COD.Values, Series, UBound1 - 1)        ' create room for values (including negative reserve)
+            .OpenData(COD.Values, Series, UBound1)        ' create room for values (including negative reserve)
             .Gallery = Gallery.Lines
             ' Add the data values to the chart
             ' --------------------------------
@@ -1156,7 +1156,7 @@ Friend Class DisplayManager
 
             Dim Lines As Integer
             Lines = FormDisplay.CountLineCheckboxes()
-            .OpenData(COD.Values, Points, UBound1 - 1)        ' create room for values (including negative reserve)
+            .OpenData(COD.Values, Points, UBound1)        ' create room for values (including negative reserve)
             .Gallery = Gallery.Lines
             ' Add the data values to the chart
             ' --------------------------------
