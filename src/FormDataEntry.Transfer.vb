@@ -240,8 +240,8 @@ Partial Friend Class FormDataEntry
                 Select Case DataEntryActionCode
                     Case 2 'Cancel
                         Return DataEntryAction.CANCELLED
-                    Case 4 ' finished
-                    Case 5 ' More
+                    Case 4 ' More
+                    Case 5 ' Finish
                     Case Else
                         Return Nothing
                 End Select
@@ -394,7 +394,7 @@ Partial Friend Class FormDataEntry
                 End If
 
                 Select Case DataEntryActionCode
-                    Case 4 ' finished
+                    Case 4 ' More
                         ' The destination is looked up by title. If the lookup gives Nothing, the
                         ' IRA-to-IRA shortcut is skipped.
                         Dim xdestplanitem As PlanItem = ReturnNamedObject(myObject.DestinationTitle)
@@ -419,7 +419,7 @@ Partial Friend Class FormDataEntry
                         ' Any other destination goes on to the tax page.
                         NextStep = DataEntryStep.SETUPPAGE2
                         Return DataEntryAction.RECURSIVE
-                    Case 5 ' More
+                    Case 5 ' Finish
                         ' Page 2 is not shown on this path, so the stored tax option is used. For
                         ' new instructions it defaults to true.
                         If myObject.TransferDeliveryAmount > 0 And Not myObject.IRATaxFromIRAFundsOption Then
