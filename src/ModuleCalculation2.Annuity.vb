@@ -511,7 +511,8 @@ Partial Module ModuleCalculation2
                                             ContingentBeneficiaryAssumedLifetime = CInt(System.Math.Ceiling(BestGuessLifeExpectancy(ContingentBeneficiaryAssumedAge)))
                                             ExpectedReturn = ExpectedReturn + (ContingentBeneficiaryAssumedLifetime - 1) * .ContingentAnnuitantLifeAnnuityAmount * .ContingentBeneficiaryPercentage
                                         Else
-                                            ContingentBeneficiaryExpectedLifetime = Person.LifeExpectancy - ContingentBeneficiaryAssumedAge
+                                            ' A beneficiary expected to die first adds no payments.
+                                            ContingentBeneficiaryExpectedLifetime = System.Math.Max(Person.LifeExpectancy - ContingentBeneficiaryAssumedAge, 1)
                                             ExpectedReturn = ExpectedReturn + (ContingentBeneficiaryExpectedLifetime - 1) * .ContingentAnnuitantLifeAnnuityAmount * .ContingentBeneficiaryPercentage
                                         End If
                                         .ExclusionRatio = .StartingContributionValue / ExpectedReturn

@@ -304,7 +304,7 @@ Public Class CalculationTests
     End Sub
 
     <Fact>
-    Public Sub AnAnnuityStartedInItsOwnersLastYearsIsCalculated()
+    Public Sub AnAnnuitysExclusionRatioCountsOnlyThePaymentsStillExpected()
         ' Pat lives to 90 (2050). Annuitized in 2049 or 2050, one year of life or none is left: the
         ' exclusion ratio once divided by zero, or came out negative.
         For Each Start In {"2049", "2050"}
@@ -314,6 +314,15 @@ Public Class CalculationTests
             ' 50,000 paid in is more than the payments still expected, so the 10,000 is all tax free.
             Assert.Contains(Start & vbTab & "0" & vbTab & "Tax payment due for annuity payment", Journal(Item(Annuities, "Annuity")))
         Next
+        ' A contingent annuity from 2030 whose beneficiary, Lee, is expected to die before Pat: Lee's
+        ' share of the expected return is none, not less than none. 50,000 / (19 * 10,000) = 0.263,
+        ' so 7,368 of each 10,000 is taxed at 20%.
+        Assert.True(Calculate(TestPlans.PlanXml("<annuities><annuity><title>Annuity</title><initialowner>Pat</initialowner><startingvalue>100000</startingvalue><startingcontributionvalue>50000</startingcontributionvalue>" &
+            "<annuitycommencementyear>2030</annuitycommencementyear><singlelifeannuitypolicy>False</singlelifeannuitypolicy><contingentannuitantpolicy>True</contingentannuitantpolicy><contingentannuitantlifeannuityamount>10000</contingentannuitantlifeannuityamount>" &
+            "<contingentbeneficiarypercentage>0.5</contingentbeneficiarypercentage><beneficiaries><beneficiary><beneficiaryname>Lee</beneficiaryname><beneficiarypercent>1</beneficiarypercent></beneficiary></beneficiaries></annuity></annuities>",
+            "<yourfederaltaxrate>0.2</yourfederaltaxrate><planyearlybuyingpower>100000</planyearlybuyingpower>").Replace("</persons>",
+            "<person><title>Lee</title><birthdate>1950-06-01</birthdate><lifeexpectancy>85</lifeexpectancy><isaspouse>True</isaspouse><isasourceofpayoutfunds>True</isasourceofpayoutfunds><expensesreductionrate>0</expensesreductionrate></person></persons>")))
+        Assert.Contains("2030" & vbTab & "1,474" & vbTab & "Tax payment due for annuity payment", Journal(Item(Annuities, "Annuity")))
     End Sub
 
     <Fact>
