@@ -593,6 +593,7 @@ Module ObjectRoutines
         Dim theOwnerDetails As OwnerDetails = Nothing
         Dim JointOwnerTitle As String = ""
         Dim lastObjectTitle As String = ""
+        Dim lastObject As PlanItem = Nothing
 
         ' A cached result is returned without searching the chain again. Only the Dead flags are
         ' refreshed, because a death can change after the owner was first resolved while the owner
@@ -621,10 +622,11 @@ Module ObjectRoutines
                 If SubjectObject.ObjectType = "person" Then
                     theOwnerTitle = theOwnerObject.Title
                 Else
-                    ' These two are overwritten on each pass, so they end up holding the joint
-                    ' owner and the title of the last non-person object reached in the chain.
+                    ' These are overwritten on each pass, so they end up holding the joint owner
+                    ' and the last non-person object reached in the chain, with its title.
                     JointOwnerTitle = theOwnerObject.JointOwner
                     lastObjectTitle = theOwnerObject.Title
+                    lastObject = theOwnerObject
                     theOwnerTitle = theOwnerObject.CurrentBeneficialOwner
                     If Len(theOwnerTitle) = 0 Then theOwnerTitle = theOwnerObject.Owner
                 End If
@@ -690,7 +692,7 @@ Module ObjectRoutines
             If Len(JointOwnerTitle) > 0 AndAlso Not .OwnerNotFound Then
                 theOwnerTitle = JointOwnerTitle
                 theObjectTitle = lastObjectTitle
-                theOwnerObject = ReturnNamedObject(lastObjectTitle)
+                theOwnerObject = lastObject
                 Do
                     If theOwnerTitle = "Third Party" And Not JointOwnersMustBePersons Then
                         .JointOwnerExists = True

@@ -171,8 +171,11 @@ Public Class FilesTests
         ' Opened by a bare name, as a command line gives it, the title on printed pages drops the extension too.
         Dim Here = Environment.CurrentDirectory
         Environment.CurrentDirectory = Dir
-        Mdi.OpenAndReadFile("plain.xml")
-        Environment.CurrentDirectory = Here
+        Try
+            Mdi.OpenAndReadFile("plain.xml")
+        Finally
+            Environment.CurrentDirectory = Here
+        End Try
         Assert.Equal("plain", CurrentFileNameSansExtension)
     End Sub
 
