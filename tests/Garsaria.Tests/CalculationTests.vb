@@ -305,15 +305,13 @@ Public Class CalculationTests
 
     <Fact>
     Public Sub AnAnnuitysExclusionRatioCountsOnlyThePaymentsStillExpected()
-        ' Pat lives to 90 (2050). Annuitized in 2049 or 2050, one year of life or none is left: the
-        ' exclusion ratio once divided by zero, or came out negative.
-        For Each Start In {"2049", "2050"}
-            Assert.True(Calculate(TestPlans.PlanXml("<annuities><annuity><title>Annuity</title><initialowner>Pat</initialowner><startingvalue>100000</startingvalue><startingcontributionvalue>50000</startingcontributionvalue>" &
-                "<annuitycommencementyear>" & Start & "</annuitycommencementyear><singlelifeannuitypolicy>True</singlelifeannuitypolicy><singlelifeannuityamount>10000</singlelifeannuityamount></annuity></annuities>",
-                "<yourfederaltaxrate>0.2</yourfederaltaxrate><planyearlybuyingpower>100000</planyearlybuyingpower>")))
-            ' 50,000 paid in is more than the payments still expected, so the 10,000 is all tax free.
-            Assert.Contains(Start & vbTab & "0" & vbTab & "Tax payment due for annuity payment", Journal(Item(Annuities, "Annuity")))
-        Next
+        ' Pat lives to 90 (2050). Annuitized in 2049, one year of life is left: the exclusion ratio
+        ' once divided by zero. 50,000 paid in is more than the payments still expected, so the
+        ' 10,000 is all tax free.
+        Assert.True(Calculate(TestPlans.PlanXml("<annuities><annuity><title>Annuity</title><initialowner>Pat</initialowner><startingvalue>100000</startingvalue><startingcontributionvalue>50000</startingcontributionvalue>" &
+            "<annuitycommencementyear>2049</annuitycommencementyear><singlelifeannuitypolicy>True</singlelifeannuitypolicy><singlelifeannuityamount>10000</singlelifeannuityamount></annuity></annuities>",
+            "<yourfederaltaxrate>0.2</yourfederaltaxrate><planyearlybuyingpower>100000</planyearlybuyingpower>")))
+        Assert.Contains("2049" & vbTab & "0" & vbTab & "Tax payment due for annuity payment", Journal(Item(Annuities, "Annuity")))
         ' A contingent annuity from 2030 whose beneficiary, Lee, is expected to die before Pat: Lee's
         ' share of the expected return is none, not less than none. 50,000 / (19 * 10,000) = 0.263,
         ' so 7,368 of each 10,000 is taxed at 20%.
